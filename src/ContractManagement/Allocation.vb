@@ -31,11 +31,11 @@ Public Class Allocation
         TableAlias2 = "Allocation_Meta" 'aka alias 2   
         TableAliasSearch = ""
 
-        StoredProcInsert() = "p_obj_itemreservation_reserve"
-        StoredProcUpdate() = ""  ' = update / if this is empty then insert statement if no update
-        StoredProcDelete() = ""  ' = delete
-        StoredProcSearch() = "" ' = Search
-        StoredProcGetByID() = "p_obj_ItemReservation_getbyid" ' = select by ID
+        StoredProcInsert = "p_obj_itemreservation_reserve"
+        StoredProcUpdate = ""  ' = update / if this is empty then insert statement if no update
+        StoredProcDelete = ""  ' = delete
+        StoredProcSearch = "" ' = Search
+        StoredProcGetByID = "p_obj_ItemReservation_getbyid" ' = select by ID
     End Sub
 
 #End Region

@@ -13,11 +13,11 @@ Public Class ChangeOrderStatus
         TableAlias1 = "ChangeOrderStatus" 'aka alias 1
         TableAlias2 = "ChangeOrderStatus_Meta" 'aka alias 2  
         TableAliasSearch = "ChangeOrderStatus"
-        StoredProcInsert() = "p_obj_contract_changeorderstatus_insert" ' Sub = insert
-        StoredProcUpdate() = "p_obj_contract_changeorderstatus_update" ' Sub = update / if this is empty then insert statement is if no update
-        StoredProcSearch() = "p_obj_contract_changeorderstatus_search" ' Sub = Search
-        StoredProcGetByID() = "p_obj_contract_changeorderstatus_getbyid" ' Function = select by ID
-        StoredProcDeleteByID() = "p_obj_contract_changeorderstatus_deletebyid"
+        StoredProcInsert = "p_obj_contract_changeorderstatus_insert" ' Sub = insert
+        StoredProcUpdate = "p_obj_contract_changeorderstatus_update" ' Sub = update / if this is empty then insert statement is if no update
+        StoredProcSearch = "p_obj_contract_changeorderstatus_search" ' Sub = Search
+        StoredProcGetByID = "p_obj_contract_changeorderstatus_getbyid" ' Function = select by ID
+        StoredProcDeleteByID = "p_obj_contract_changeorderstatus_deletebyid"
         StoredProcDelete = "p_obj_contract_changeorderstatus_delete"
     End Sub
 

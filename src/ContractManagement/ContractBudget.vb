@@ -18,12 +18,12 @@ Public Class ContractBudget
         TableAlias5 = "ContractBudgetTransaction"
         TableAlias6 = "ContractBudgetTransaction_Meta"
         TableAliasSearch = "ContractBudget"
-        StoredProcInsert() = "p_obj_contractbudget_insert" ' Sub = insert
-        StoredProcUpdate() = "p_obj_contractbudget_update" ' Sub = update / if this is empty then insert statement is if no update
-        StoredProcDelete() = "p_obj_contractbudget_delete" ' Sub = delete
-        StoredProcSearch() = "p_obj_contractbudget_search" ' Sub = Search
-        StoredProcGetByID() = "p_obj_contractbudget_getbyid" ' Function = select by ID
-        StoredProcDeleteByID() = "p_obj_contractbudget_deletebyid"
+        StoredProcInsert = "p_obj_contractbudget_insert" ' Sub = insert
+        StoredProcUpdate = "p_obj_contractbudget_update" ' Sub = update / if this is empty then insert statement is if no update
+        StoredProcDelete = "p_obj_contractbudget_delete" ' Sub = delete
+        StoredProcSearch = "p_obj_contractbudget_search" ' Sub = Search
+        StoredProcGetByID = "p_obj_contractbudget_getbyid" ' Function = select by ID
+        StoredProcDeleteByID = "p_obj_contractbudget_deletebyid"
     End Sub
 #End Region
 

@@ -14,11 +14,11 @@ Public Class ContractBudgetManualPosting
         TableAlias1 = "ContractBudgetTransactions" 'aka alias 1
         TableAlias2 = "ContractBudgetTransactions_Meta" 'aka alias 2  
         TableAliasSearch = "ContractBudgetTransactions"
-        StoredProcInsert() = "p_obj_contractbudget_manualposting_insert" ' Sub = insert
-        StoredProcUpdate() = "p_obj_contractbudget_manualposting_update" ' Sub = update / if this is empty then insert statement is if no update
-        StoredProcDelete() = "p_obj_contractbudget_manualposting_delete" ' Sub = delete
-        StoredProcGetByID() = "p_obj_contractbudget_manualposting_getbyid" ' Function = select by ID
-        StoredProcDeleteByID() = "p_obj_contractbudget_manualposting_deletebyid"
+        StoredProcInsert = "p_obj_contractbudget_manualposting_insert" ' Sub = insert
+        StoredProcUpdate = "p_obj_contractbudget_manualposting_update" ' Sub = update / if this is empty then insert statement is if no update
+        StoredProcDelete = "p_obj_contractbudget_manualposting_delete" ' Sub = delete
+        StoredProcGetByID = "p_obj_contractbudget_manualposting_getbyid" ' Function = select by ID
+        StoredProcDeleteByID = "p_obj_contractbudget_manualposting_deletebyid"
     End Sub
 #End Region
 End Class

@@ -125,7 +125,7 @@ Public Class ItemLocation
         db.Add("@username", MyBase.UserName)
         db.Add("@XML", pobjDataSet.GetXml)
 
-        SaveAsNew = db.Execute()
+        SaveAsNew = db.Execute(Support.Database.ResultType.Scalar)
 
     End Function
 
@@ -135,7 +135,7 @@ Public Class ItemLocation
         db.Add("@username", MyBase.UserName)
         db.Add("@XML", pobjDataSet.GetXml)
 
-        SaveAsNewVM = db.Execute()
+        SaveAsNewVM = db.Execute(Support.Database.ResultType.Scalar)
 
     End Function
 

@@ -35,7 +35,7 @@ Namespace Production
 		''' at least two result sets, or Tables(1) throws IndexOutOfRangeException.
 		''' </summary>
 		Public Function GetUnplannedItems(ByVal FacilityID As Integer, ByVal Processes As String, ByVal FromDate As Date, ByVal ToDate As Date, ByVal PlannedData As DataSet) As DataSet
-			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_unplanned", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_unplanned", ConnectString, True, False, True)
 
 			objDatabase.Add("@UserName", UserName)
 			objDatabase.Add("@FacilityID", FacilityID)
@@ -71,7 +71,7 @@ Namespace Production
 		''' Expects three result sets. The SelectData set is sent whole as XML.
 		''' </summary>
 		Public Function GetWorkOrders(ByVal SelectData As DataSet, ByVal StartDate As Date, ByVal EndDate As Date) As DataSet
-			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_workorders", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_workorders", ConnectString, True, False, True)
 
 			objDatabase.Add("@UserName", UserName)
 			objDatabase.Add("@PlanningDetail", SelectData.GetXml())
@@ -90,7 +90,7 @@ Namespace Production
 		''' Any value the procedure returns is ignored.
 		''' </summary>
 		Public Sub CancelWorkOrder(ProductionWorkOrderID As Integer, LotID As Integer, FacilityID As Integer)
-			Dim objDatabase As New Support.Database("p_obj_production_planning_detail_cancel_workorder", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_planning_detail_cancel_workorder", ConnectString, True, False, True)
 
 			objDatabase.Add("@UserName", UserName)
 			objDatabase.Add("@FacilityID", FacilityID)
@@ -109,7 +109,7 @@ Namespace Production
 									  OldProductionWorkStationID As Integer, OldItemLocationID As Integer, UpdateProcessTime As Boolean,
 										FixedMinutes As Double, PerUnitMinutes As Double)
 
-			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_update_process", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_update_process", ConnectString, True, False, True)
 
 			objDatabase.Add("@UserName", UserName)
 			objDatabase.Add("@LotID", LotID)
@@ -132,7 +132,7 @@ Namespace Production
 		''' Takes the same input as GetWorkOrders, but only one table, WorkOrders, is named.
 		''' </summary>
 		Public Function GetWorkOrdersPriority(ByVal SelectData As DataSet, ByVal StartDate As Date, ByVal EndDate As Date) As DataSet
-			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_workorderpriority", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_workorderpriority", ConnectString, True, False, True)
 
 			objDatabase.Add("@UserName", UserName)
 			objDatabase.Add("@PlanningDetail", SelectData.GetXml())
@@ -150,7 +150,7 @@ Namespace Production
 		''' names must match what the procedure reads.
 		''' </summary>
 		Public Sub SaveWorkOrdersPriority(PriorityData As DataSet, StartDate As DateTime)
-			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_workorderpriority_update", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_workorderpriority_update", ConnectString, True, False, True)
 
 			objDatabase.Add("@UserName", UserName)
 			objDatabase.Add("@PriorityData", PriorityData.GetXml())
@@ -166,7 +166,7 @@ Namespace Production
 		''' whose format the procedure defines.
 		''' </summary>
 		Public Function GetDetailPlanning(startDate As DateTime, endDate As DateTime, facilities As String, processes As String) As DataSet
-			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_get_plans", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_get_plans", ConnectString, True, False, True)
 
 			objDatabase.Add("@UserName", UserName)
 			objDatabase.Add("@Facilities", facilities)
@@ -237,7 +237,7 @@ Namespace Production
 		''' sets are expected.
 		''' </summary>
 		Public Function GetDetailPlanningLot(lotId As Integer) As DataSet
-			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_lot", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_lot", ConnectString, True, False, True)
 
 			objDatabase.Add("@UserName", UserName)
 			objDatabase.Add("@LotID", lotId)
@@ -262,7 +262,7 @@ Namespace Production
 		''' Fourteen result sets are expected, and no relations are added.
 		''' </summary>
 		Public Function GetDetailPlanningLocation(itemLocationId As Integer) As DataSet
-			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_itemlocation", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_itemlocation", ConnectString, True, False, True)
 
 			objDatabase.Add("@UserName", UserName)
 			objDatabase.Add("@ItemLocationID", itemLocationId)
@@ -293,7 +293,7 @@ Namespace Production
 		''' expected.
 		''' </summary>
 		Public Function GetDetailPlanningWorkStation(workStationid As Integer) As DataSet
-			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_workStation", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_workStation", ConnectString, True, False, True)
 
 			objDatabase.Add("@UserName", UserName)
 			objDatabase.Add("@WorkStationID", workStationid)
@@ -322,7 +322,7 @@ Namespace Production
 		''' sets are expected.
 		''' </summary>
 		Public Function GetDetailPlanningProductionProcess(productionProcessid As Integer) As DataSet
-			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_productionprocess", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_productionprocess", ConnectString, True, False, True)
 
 			objDatabase.Add("@UserName", UserName)
 			objDatabase.Add("@ProductionProcessID", productionProcessid)
@@ -354,7 +354,7 @@ Namespace Production
 		''' result sets are expected.
 		''' </summary>
 		Public Function GetItemsForReissue(WorkOrderIDs As String) As DataSet
-			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_getitems_for_reissue", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_detailedplanning_getitems_for_reissue", ConnectString, True, False, True)
 
 			objDatabase.Add("@UserName", UserName)
 			objDatabase.Add("@ProductionWorkOrderIDs", WorkOrderIDs)
@@ -374,7 +374,7 @@ Namespace Production
 		''' Plans goes through GetXml, so its deleted rows and null columns are not sent.
 		''' </summary>
 		Public Sub ReissuedPlans(Plans As DataSet, FacilityID As Integer)
-			Dim objDatabase As New Support.Database("p_obj_production_planning_detail_reissue_plans", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_planning_detail_reissue_plans", ConnectString, True, False, True)
 
 			objDatabase.Add("@UserName", UserName)
 			objDatabase.Add("@FacilityID", FacilityID)

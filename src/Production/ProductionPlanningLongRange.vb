@@ -46,7 +46,7 @@ Namespace Production
 		''' carried as data in the set. An empty set sends only the root element.
 		''' </summary>
 		Public Sub Updatedata(ByVal tdsUpdates As DataSet)
-			Dim objDatabase As New Support.Database(StoredProcUpdate, ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database(StoredProcUpdate, ConnectString, True, False, True)
 			objDatabase.Add("@username", UserName)
 			objDatabase.Add("@xml", tdsUpdates.GetXml)
 			objDatabase.Execute(Support.Database.ResultType.Scalar, False, True)
@@ -56,7 +56,7 @@ Namespace Production
 		''' contract are sent as -1 and view as 1.
 		''' </summary>
 		Public Function RetrieveData(ByVal dteStartDate As String, ByVal dteEndDate As String, Optional ByVal tintFacility As Integer = -1, Optional tintViewID As Integer = 1, Optional tintContractID As Integer = -1) As DataSet
-			Dim objDatabase As New Support.Database(StoredProcGetByID, ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database(StoredProcGetByID, ConnectString, True, False, True)
 
 			objDatabase.Add("@username", UserName)
 			objDatabase.Add("@StartDate", dteStartDate)
@@ -85,7 +85,7 @@ Namespace Production
 		''' Sends only the user name, so every other procedure parameter must have a default.
 		''' </summary>
 		Public Function RetrieveData() As DataSet
-			Dim objDatabase As New Support.Database(StoredProcGetByID, ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database(StoredProcGetByID, ConnectString, True, False, True)
 
 			objDatabase.Add("@username", UserName)
 
@@ -99,7 +99,7 @@ Namespace Production
 
 		Public Function GetLotData(ByVal intContractID As Integer, ByVal intPhaseID As Integer) As DataSet
 
-			Dim objDatabase As New Support.Database("p_obj_production_planning_longrange_get_lots", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_planning_longrange_get_lots", ConnectString, True, False, True)
 
 			objDatabase.Add("@username", UserName)
 			objDatabase.Add("@ContractID", intContractID)
@@ -116,7 +116,7 @@ Namespace Production
 
 		Public Sub UpdateDetailLink(dataSet As DataSet)
 
-			Dim objDatabase As New Support.Database("p_obj_production_planning_longrange_update_detail_link", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_planning_longrange_update_detail_link", ConnectString, True, False, True)
 
 			objDatabase.Add("@username", UserName)
 			objDatabase.Add("@xml", dataSet.GetXml())

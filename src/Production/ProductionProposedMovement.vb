@@ -58,7 +58,7 @@ Namespace Production
 
 			' No @Remove is sent, so the procedure's own default decides what happens to movements
 			' left empty.
-			Dim objDatabase As New Support.Database("p_obj_production_proposed_movement_delete_items", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_proposed_movement_delete_items", ConnectString, True, False, True)
 			Dim objResult As Object
 
 			objDatabase.Add("@username", UserName)
@@ -68,7 +68,7 @@ Namespace Production
 		End Sub
 		Public Sub DeleteMovementItems(ByVal pobjDataSet As DataSet, ByVal RemoveEmptyMovements As Boolean)
 
-			Dim objDatabase As New Support.Database("p_obj_production_proposed_movement_delete_items", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_proposed_movement_delete_items", ConnectString, True, False, True)
 			Dim objResult As Object
 
 			objDatabase.Add("@username", UserName)
@@ -80,7 +80,7 @@ Namespace Production
 
 		Public Function GetMovementItems(ByVal pobjDataSet As DataSet, ByVal DisplayInstances As Boolean) As DataSet
 
-			Dim objDatabase As New Support.Database("p_obj_production_proposed_movement_items_get", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_proposed_movement_items_get", ConnectString, True, False, True)
 			Dim dsRV As DataSet
 
 			objDatabase.Add("@username", UserName)
@@ -100,7 +100,7 @@ Namespace Production
 		''' </summary>
 		Public Function GetProcessesToAdd(ByVal pobjDataSet As DataSet) As DataSet
 
-			Dim objDatabase As New Support.Database("p_obj_production_proposed_movement_getprocesses_toadd", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_proposed_movement_getprocesses_toadd", ConnectString, True, False, True)
 			Dim dsRV As DataSet
 
 			objDatabase.Add("@username", UserName)
@@ -129,7 +129,7 @@ Namespace Production
 		''' </summary>
 		Public Function GetPackagesToAdd(ByVal pobjDataSet As DataSet) As DataSet
 
-			Dim objDatabase As New Support.Database("p_obj_production_proposed_movement_getpackages_toadd", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_proposed_movement_getpackages_toadd", ConnectString, True, False, True)
 			Dim dsRV As DataSet
 
 			objDatabase.Add("@username", UserName)
@@ -156,7 +156,7 @@ Namespace Production
 
 			' GetXml carries no schema or row state, so the procedure sees only the rows present
 			' in the set, whatever their state.
-			Dim objDatabase As New Support.Database("p_obj_production_proposed_movement_items_add", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_proposed_movement_items_add", ConnectString, True, False, True)
 			Dim dsRV As DataSet
 
 			objDatabase.Add("@username", UserName)
@@ -167,7 +167,7 @@ Namespace Production
 		End Sub
 		Public Sub AddMovementPackages(ByVal pobjDataSet As DataSet)
 
-			Dim objDatabase As New Support.Database("p_obj_production_proposed_movement_packages_add", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_proposed_movement_packages_add", ConnectString, True, False, True)
 			Dim dsRV As DataSet
 
 			objDatabase.Add("@username", UserName)
@@ -188,7 +188,7 @@ Namespace Production
 
 			' The whole set is sent as one XML document. Deleted rows and null columns are not
 			' included.
-			Dim objDatabase As New Support.Database("p_obj_Production_Proposed_Movement_BatchUpdate", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_Production_Proposed_Movement_BatchUpdate", ConnectString, True, False, True)
 			Dim dsRV As DataSet
 
 			objDatabase.Add("@username", UserName)
@@ -206,7 +206,7 @@ Namespace Production
 		Public Function GetReportsByID(productionProposedMovementID As Integer) As DataSet
 
 			' Only the first result set is named.
-			Dim objDatabase As New Support.Database("p_obj_production_proposed_movement_get_reports_by_id", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_proposed_movement_get_reports_by_id", ConnectString, True, False, True)
 			Dim dsRV As DataSet
 
 			objDatabase.Add("@username", UserName)
@@ -228,7 +228,7 @@ Namespace Production
 
 			' The table has the same name as in GetReportsByID, so the same code can read both
 			' results.
-			Dim objDatabase As New Support.Database("p_obj_production_proposed_movement_get_reports_by_pwocid", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_production_proposed_movement_get_reports_by_pwocid", ConnectString, True, False, True)
 			Dim dsRV As DataSet
 
 			objDatabase.Add("@username", UserName)

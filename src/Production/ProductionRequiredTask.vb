@@ -56,7 +56,7 @@ Namespace Production
 		''' by position.
 		''' </summary>
 		Public Function RequiredTasksGetWizard(ByVal WorkOrderType As Integer) As DataSet
-			Dim objDatabase As New Support.Database("p_obj_productionrequiredtask_getwizard", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_productionrequiredtask_getwizard", ConnectString, True, False, True)
 			Dim dsRV As DataSet
 
 			objDatabase.Add("@username", UserName)
@@ -69,7 +69,7 @@ Namespace Production
 		End Function
 
 		Public Function RequiredTasksPropertiesByPropertyType(ByVal PropertyType As Integer) As DataSet
-			Dim objDatabase As New Support.Database("p_obj_productionrequiredtask_getbypropertytype", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_productionrequiredtask_getbypropertytype", ConnectString, True, False, True)
 			Dim dsRV As DataSet
 
 			objDatabase.Add("@username", UserName)
@@ -85,7 +85,7 @@ Namespace Production
 		End Function
 
 		Public Sub RequiredTasksUpdateWizard(ByVal WorkOrderType As Integer, ByVal DeleteAllExistingTasks As Boolean, ByVal InstanceMode As Boolean, ByVal ExtractedData As DataSet)
-			Dim objDatabase As New Support.Database("p_obj_productionrequiredtask_updatewizard", ConnectString, blnUseStoredProcs:=True, blnWriteLog:=False, blnWriteErrorLog:=True)
+			Dim objDatabase As New Support.Database("p_obj_productionrequiredtask_updatewizard", ConnectString, True, False, True)
 
 			objDatabase.Add("@username", UserName)
 			objDatabase.Add("@DeleteAllTasks", DeleteAllExistingTasks)

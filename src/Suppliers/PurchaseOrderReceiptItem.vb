@@ -71,7 +71,7 @@ Namespace Suppliers
                                                    , ByVal SectionType As Integer _
                                                    , ByVal SectionSize As String _
                                                    , Optional FacilityID As Integer = 0 _
-                                                   , Optional ReceiptDate = Nothing _
+                                                   , Optional ReceiptDate As Object = Nothing _
                                                    ) As DataSet
       If rows = 0 Then rows = 1000
       ' A supplierID of 0 returns Nothing rather than an empty dataset, so callers must check for
