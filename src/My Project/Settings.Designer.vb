@@ -20,7 +20,7 @@ Namespace My
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.SpecialSettingAttribute(Global.System.Configuration.SpecialSetting.WebServiceUrl),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://localhost/RemoteConnection.asmx")>  _
         Public ReadOnly Property VelveTra_SelvaTo_StruMISRemoteConnection() As String
             Get
                 Return CType(Me("VelveTra_SelvaTo_StruMISRemoteConnection"),String)
