@@ -81,7 +81,7 @@ Namespace Customers
             objDatabase.Add("@UserName", Me.UserName)
             objDatabase.Add("@SalesOrderItemID", pSalesOrderItemID)
             objDatabase.Add("@TransactionID", pTransactionID)
-            objDatabase.Execute()
+            objDatabase.Execute(VelveTra.Support.Database.ResultType.Scalar)
         End Sub
 
         Public Sub UpdateQty(pDataSet As DataSet, pTransactionID As Integer)
@@ -129,7 +129,7 @@ Namespace Customers
             If pTrackingGuidID > 0 Then
                 objDatabase.Add("@ItemInventoryTrackingGuidID", pTrackingGuidID)
             End If
-            objDatabase.Execute()
+            objDatabase.Execute(VelveTra.Support.Database.ResultType.Scalar)
         End Sub
 
         ''' <summary>

@@ -53,14 +53,14 @@ Namespace Item
             ' The whole DataSet is sent as XML text, with its DataSet and table names as the
             ' element names.
             objDatabase.Add("@XML", pXML.GetXml())
-            objDatabase.Execute()
+            objDatabase.Execute(Database.ResultType.Scalar, False, True)
         End Sub
 
         Public Sub DeleteInventoryLines(ByVal pXML As DataSet)
             Dim objDatabase As New Database("p_obj_iteminventoryreceivefromworkorder_deletelines", ConnectString)
             objDatabase.Add("@UserName", UserName)
             objDatabase.Add("@XML", pXML.GetXml())
-            objDatabase.Execute()
+            objDatabase.Execute(Database.ResultType.Scalar, False, True)
         End Sub
 
         Public Function GetCompletedWorkOrders(ByVal pTransactionID As Integer, ByVal pID As Integer, _

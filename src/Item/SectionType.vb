@@ -71,7 +71,7 @@ Public Class SectionType
         mdbDatabase.Add("@DisplayFlatInNestWizard", tblDisplayFlatInNestWizard)
         mdbDatabase.Add("@ApplyDisplayFlatInNestWizard", ApplyDisplayFlatInNestWizard)
 
-        mdbDatabase.Execute()
+        mdbDatabase.Execute(Support.Database.ResultType.Scalar)
     End Sub
 
     Function GetLinearWeightCalcWithEach() As Data.DataSet

@@ -113,7 +113,7 @@ Namespace Suppliers
 			tobjDatabase.Add("@xml", pobjDataset.GetXml())
 
 			'Reverse the lines
-			tobjDatabase.Execute()
+			tobjDatabase.Execute(Support.Database.ResultType.Scalar, False, True)
 		End Sub
 
 #Region " UDFs "
