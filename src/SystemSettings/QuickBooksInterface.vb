@@ -511,21 +511,16 @@ Namespace SystemSettings
                             lstrSQLValues &= Format(drQBRecordData("Value"), "0.00") & ","
 
                             'Add Customer - Not available for Purchase Invoice
-                            If IsNothing(m_dtDataToExport.Columns("Contract")) = False Then
-                                ' This is reached only when the table has a Contract column. A
-                                ' contract takes priority over a plain customer, and a line with
-                                ' neither gets an empty ListID.
-                                If IsDBNull(drQBRecordData("Contract")) = False Then
-                                    ' The job lookup resolves the customer as well, so both
-                                    ' Contract and Customer must be filled on this row.
-                                    lstrSQLValues &= "'" & Me.GetJobListID(drQBRecordData("Contract"), drQBRecordData("Customer")) & "',"        'Customer attached to the Job using Parent List ID                            
-                                Else
-                                    If IsDBNull(drQBRecordData("Customer")) = False Then
-                                        lstrSQLValues &= "'" & Me.GetCustomerListID(drQBRecordData("Customer")) & "',"
-                                    Else
-                                        lstrSQLValues &= "'',"      'Customer not required for this document
-                                    End If
-                                End If
+                            ' A contract takes priority over a plain customer, and a line with
+                            ' neither (or a table without those columns) gets an empty ListID.
+                            If IsNothing(m_dtDataToExport.Columns("Contract")) = False AndAlso IsDBNull(drQBRecordData("Contract")) = False Then
+                                ' The job lookup resolves the customer as well, so both
+                                ' Contract and Customer must be filled on this row.
+                                lstrSQLValues &= "'" & Me.GetJobListID(drQBRecordData("Contract"), drQBRecordData("Customer")) & "',"        'Customer attached to the Job using Parent List ID                            
+                            ElseIf IsNothing(m_dtDataToExport.Columns("Customer")) = False AndAlso IsDBNull(drQBRecordData("Customer")) = False Then
+                                lstrSQLValues &= "'" & Me.GetCustomerListID(drQBRecordData("Customer")) & "',"
+                            Else
+                                lstrSQLValues &= "'',"      'Customer not required for this document
                             End If
 
                             'Add TaxCode
@@ -570,14 +565,12 @@ Namespace SystemSettings
 
                             'Add Customer - Link Contract to Customer if exists, otherwise link Customer to QuickBooks Customer File
                             'Customer file in QuickBooks linked to other files - eg a contract links to Customer.  Payments link to contract not customer
-                            If IsNothing(m_dtDataToExport.Columns("Contract")) = False Then
-                                ' When Contract is present the line is linked to the job under the
-                                ' customer. Otherwise it is linked to the customer record itself.
-                                If IsDBNull(drQBRecordData("Contract")) = False Then
-                                    lodbcCustomer = New OdbcParameter("@Customer", Me.GetJobListID(drQBRecordData("Contract"), drQBRecordData("Customer")))        'Customer attached to the Job using Parent List ID
-                                Else
-                                    lodbcCustomer = New OdbcParameter("@Customer", Me.GetCustomerListID(drQBRecordData("Customer")))
-                                End If
+                            ' When Contract is present the line is linked to the job under the
+                            ' customer. Otherwise it is linked to the customer record itself.
+                            If IsNothing(m_dtDataToExport.Columns("Contract")) = False AndAlso IsDBNull(drQBRecordData("Contract")) = False Then
+                                lodbcCustomer = New OdbcParameter("@Customer", Me.GetJobListID(drQBRecordData("Contract"), drQBRecordData("Customer")))        'Customer attached to the Job using Parent List ID
+                            Else
+                                lodbcCustomer = New OdbcParameter("@Customer", Me.GetCustomerListID(drQBRecordData("Customer")))
                             End If
 
                             'Add AccountCode
@@ -706,8 +699,8 @@ Namespace SystemSettings
                             Dim lodbcDate As New OdbcParameter("@Date", "{d'" & Format(Date.Parse(drTable("TimesheetDate")), "yyyy-MM-dd") & "'}")
 
                             'Add CustomerRefListID
-                            If Me.GetCustomerListID(drTable("Customer")) = String.Empty Then
-                                lodbcCustomer = New OdbcParameter("@CustomerRefListID", Me.GetCustomerListID(drTable("Customer")))
+                            If IsDBNull(drTable("Customer")) = True Then
+                                lodbcCustomer = New OdbcParameter("@CustomerRefListID", String.Empty)
                             Else
                                 ' The time is booked to the job under the customer, so both
                                 ' Contract and Customer must name existing records.
