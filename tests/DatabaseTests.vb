@@ -58,4 +58,29 @@ Public Class DatabaseTests
         Assert.Equal("Cost code already exists", ex.Message)
         Assert.IsType(Of System.Web.Services.Protocols.SoapException)(ex.InnerException)
     End Sub
+    <Fact>
+    Public Sub TheClientsAsyncFormsRaiseTheirCompletedEvents()
+        StandIn.Reset()
+        StandIn.Load(StandIn.MakeTable("p_obj_test_async", "Value", {"<x/>"}))
+        Dim client As New VelveTra.SelvaTo.StruMISRemoteConnection() With {.Url = StandIn.Url}
+        Dim done As New Threading.ManualResetEventSlim()
+        Dim xml As String = Nothing
+        AddHandler client.ExecuteCompressedXMLCompleted, Sub(sender, e)
+                                                             xml = Compression.DeCompressToString(e.Result)
+                                                             done.Set()
+                                                         End Sub
+        client.ExecuteCompressedXMLAsync(Compression.Compress("<Command><Procedure Name=""p_obj_test_async""/></Command>"))
+        Assert.True(done.Wait(10000))
+        Assert.Equal("<root><x/></root>", xml)
+
+        Dim failed As Exception = Nothing
+        done.Reset()
+        AddHandler client.ExecuteUnCompressedScalarCompleted, Sub(sender, e)
+                                                                  failed = Record.Exception(Function() e.Result)
+                                                                  done.Set()
+                                                              End Sub
+        client.ExecuteUnCompressedScalarAsync("not a command")
+        Assert.True(done.Wait(10000))
+        Assert.IsType(Of Reflection.TargetInvocationException)(failed)
+    End Sub
 End Class
