@@ -16,13 +16,16 @@ Public Module StandIn
         End Get
     End Property
 
+    ''' <summary>Where the customer feedback stand-in keeps what it received (see stubs/RemoteConnection/Feedback.vb).</summary>
+    Public ReadOnly Property FeedbackFolder As String = Path.Combine(Path.GetTempPath(), "velvetra-feedback-" & Guid.NewGuid().ToString("N"))
+
     Private Function Start() As String
         Dim probe As New TcpListener(IPAddress.Loopback, 0)
         probe.Start()
         Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
         probe.Stop()
         Dim exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "RemoteConnection.exe")
-        Dim info As New ProcessStartInfo("mono", """" & exe & """ " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim info As New ProcessStartInfo("mono", """" & exe & """ " & port & " ""feedback=" & FeedbackFolder & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Dim process = Diagnostics.Process.Start(info)
         AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() If Not process.HasExited Then process.Kill()
         process.StandardOutput.ReadLine()

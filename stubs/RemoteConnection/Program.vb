@@ -1,7 +1,8 @@
 ' Stand-in for the application's database behind the SOAP "remote connection" service (src/SelvaTo):
 ' not the real stored procedures. It serves the operations of src/SelvaTo/Reference.vb on 127.0.0.1
 ' and answers each command from tables held in memory (see Store.vb).
-' Start: RemoteConnection.exe PORT [compression=true|false] [data=DataSet.xml]
+' Requests to CustomerService.asmx go to the customer feedback stand-in (Feedback.vb).
+' Start: RemoteConnection.exe PORT [compression=true|false] [data=DataSet.xml] [feedback=DIR]
 Imports System.IO
 Imports System.IO.Compression
 Imports System.Net
@@ -22,6 +23,7 @@ Module Program
             Select Case pair(0).ToLowerInvariant()
                 Case "compression" : UseCompression = Boolean.Parse(pair(1))
                 Case "data" : Store.Load(File.ReadAllText(pair(1)))
+                Case "feedback" : Feedback.Folder = pair(1)
             End Select
         Next
         Dim listener As New HttpListener()
@@ -48,7 +50,7 @@ Module Program
         Dim status = 200
         Dim body As String
         Try
-            body = Respond(call_.LocalName, call_)
+            body = If(context.Request.Url.AbsolutePath.Contains("CustomerService.asmx"), Feedback.Respond(call_), Respond(call_.LocalName, call_))
         Catch ex As Exception
             status = 500
             Dim message = If(TypeOf ex Is StoreException, ex.Message, "Stand-in¦" & call_.LocalName & "¦0¦" & ex.Message)
