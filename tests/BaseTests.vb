@@ -91,13 +91,15 @@ Public Class BaseTests
     End Sub
 
     <Fact>
-    Public Sub MaintainRecords_SearchSendsPositionalParametersAndAFailedUpdateUnwrapsTheNotes()
+    Public Sub MaintainRecords_SearchAndGetByIDSendTheirOptionsAndAFailedUpdateUnwrapsTheNotes()
         StandIn.Reset()
         Dim codes As New CostCode("tester", StandIn.Url) With {.DisplayInstance = True}
         codes.Search({DBNull.Value, 4, "A[1]", "x", "", DBNull.Value})
         Dim sent = StandIn.Sent("p_obj_CostCode_search")
         Assert.Equal({"@username", "@id", "@name", "@p1", "@p2", "@DisplayInstance"}, sent.Keys)
         Assert.Equal({"tester", "4", "A[[]1]", "x", "*", "1"}, sent.Values)
+        codes.GetByID(3, True, "auditor")
+        Assert.Equal({"@username=auditor", "@id=3", "@DisplayInstance=1", "@CancelRecentlyUsed=1"}, StandIn.Sent("p_obj_CostCode_getbyid").Select(Function(p) p.Key & "=" & p.Value))
 
         StandIn.Load(StandIn.MakeTable("stub_errors", "Procedure,Message", {"p_obj_CostCode_update", "Name already used"}))
         Dim data As New DataSet()
