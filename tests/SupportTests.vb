@@ -55,7 +55,7 @@ Public Class SupportTests
             Assert.Equal("31", registry.GetRegistryKey(key, "GridColumns"))
             Assert.Null(registry.GetRegistryKey(key, "NotSet"))
         Finally
-            Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(key, False)
+            Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\VelveTraTests", False)
         End Try
     End Sub
 
