@@ -258,8 +258,7 @@ Public Class BaseTests
         codes.UpdateUserRestrictionData(4, restrictions)
         Assert.Equal(2, SentXml("p_obj_userrestriction_data_update").SelectNodes("//Users").Count)
         Assert.Equal("4", StandIn.Sent("p_obj_userrestriction_data_update")("@ID"))
-        ' The stand-in's *_delete rule reads @XML, which this procedure does not take: it records the call, then refuses it.
-        Record.Exception(Sub() codes.DeleteUserRestrictionData(4))
+        codes.DeleteUserRestrictionData(4)
         Assert.Equal({"tester", "CostCode", "4"}, StandIn.Sent("p_obj_userrestriction_data_delete").Values)
     End Sub
 

@@ -83,6 +83,7 @@ Public Class Store
         End While
 
         Dim verb = procedure.Substring(procedure.LastIndexOf("_"c) + 1).ToLowerInvariant()
+        If (verb = "insert" OrElse verb = "update" OrElse verb = "delete") AndAlso Not parameters.ContainsKey("@XML") Then verb = ""
         Dim entity = EntityName(procedure)
         Dim answerTables As New List(Of DataTable)
         Select Case verb
