@@ -46,13 +46,13 @@ Namespace DocumentManagement
       objDatabase.Add("@ContactID", intContactID)
       dtsEntities = objDatabase.Execute(Support.Database.ResultType.Scalar, False, True)
     End Sub
-    Public Sub AddDocumentDistributionListRecipient(ByVal pintTransmittalID As Integer, ByVal pintPackageID As Integer)
+    Public Sub AddDocumentDistributionListRecipient(ByVal pintID As Integer, ByVal pintPackageID As Integer)
       Dim objDatabase As New Support.Database("p_obj_document_package_add_distribution_recipient", Me.ConnectString, True, False, True)
       Dim dtsEntities As DataSet
 
       objDatabase.Add("@username", Me.UserName)
-      objDatabase.Add("@id", pintPackageID)
-      objDatabase.Add("@packageID", pintTransmittalID)
+      objDatabase.Add("@id", pintID)
+      objDatabase.Add("@packageID", pintPackageID)
       dtsEntities = objDatabase.Execute(Support.Database.ResultType.Scalar, False, True)
     End Sub
 

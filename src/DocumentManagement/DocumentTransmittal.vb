@@ -185,7 +185,8 @@ Namespace DocumentManagement
     End Sub
     ''' <summary>
     ''' Sends the wizard selection as the dataset's XML along with the transmittal settings.
-    ''' pResponseDate and pNotes are typed Object, so they can carry either a value or DBNull.Value.
+    ''' pResponseDate and pNotes are typed Object, and Database.Add picks its overload for them at
+    ''' run time: each must hold a value (a Date, a String); DBNull.Value or Nothing makes it throw.
     ''' </summary>
     Public Function CreateTransmittalFromWizard(ByVal objDataSet As DataSet, ByVal pName As String, pSentBy As Integer, pReason As Integer,
                                                 pAcknowledge As Integer, pResponse As Integer, pResponseDate As Object, pNotes As Object,
