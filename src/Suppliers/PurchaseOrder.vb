@@ -161,7 +161,7 @@ Public Class PurchaseOrder
 
         If WebServiceMode Then
             ' Using disposes the client once the call returns, so each call creates a new one.
-            Using objPurchaseOrder As New StruMISWebClient.Purchasing.PurchaseOrder(StrumisWebServiceUrl, UserName, AuthenticationToken)
+            Using objPurchaseOrder As New BrivoRixWebClient.Purchasing.PurchaseOrder(StrumisWebServiceUrl, UserName, AuthenticationToken)
                 objSearchResults = objPurchaseOrder.Search(tarrParameters)
             End Using
         Else
@@ -177,7 +177,7 @@ Public Class PurchaseOrder
         Dim objChildTable As DataColumn()
 
         If WebServiceMode Then
-            Using objPurchaseOrder As New StruMISWebClient.Purchasing.PurchaseOrder(StrumisWebServiceUrl, UserName, AuthenticationToken)
+            Using objPurchaseOrder As New BrivoRixWebClient.Purchasing.PurchaseOrder(StrumisWebServiceUrl, UserName, AuthenticationToken)
                 objResultsDataset = objPurchaseOrder.GetById(tintEntityID)
             End Using
         Else
@@ -203,7 +203,7 @@ Public Class PurchaseOrder
     Public Overrides Function Insert(ByVal tobjDataSet As DataSet) As Integer
 
         If WebServiceMode Then
-            Using webBusObj = New StruMISWebClient.Purchasing.PurchaseOrder(StrumisWebServiceUrl, UserName, AuthenticationToken)
+            Using webBusObj = New BrivoRixWebClient.Purchasing.PurchaseOrder(StrumisWebServiceUrl, UserName, AuthenticationToken)
                 Insert = webBusObj.Insert(tobjDataSet)
             End Using
         Else
@@ -218,7 +218,7 @@ Public Class PurchaseOrder
     ''' </summary>
     Public Overloads Function Insert(ByVal tobjDataSet As DataSet, modifyValues As Integer, SourceUserFieldPurchaseOrderID As Integer) As Integer
         If WebServiceMode Then
-            Using webBusObj = New StruMISWebClient.Purchasing.PurchaseOrder(StrumisWebServiceUrl, UserName, AuthenticationToken)
+            Using webBusObj = New BrivoRixWebClient.Purchasing.PurchaseOrder(StrumisWebServiceUrl, UserName, AuthenticationToken)
                 Insert = webBusObj.Insert(tobjDataSet)
             End Using
         Else
@@ -271,7 +271,7 @@ Public Class PurchaseOrder
     Public Shadows Sub Update(ByVal tobjDataSet As DataSet)
 
         If WebServiceMode Then
-            Using webBusiObj = New StruMISWebClient.Purchasing.PurchaseOrder(StrumisWebServiceUrl, UserName, AuthenticationToken)
+            Using webBusiObj = New BrivoRixWebClient.Purchasing.PurchaseOrder(StrumisWebServiceUrl, UserName, AuthenticationToken)
                 ' Web mode needs a PurchaseOrder table whose first row holds PurchaseOrderID.
                 Call webBusiObj.Update(CInt(tobjDataSet.Tables("PurchaseOrder").Rows(0)("PurchaseOrderID")), tobjDataSet)
             End Using
@@ -326,7 +326,7 @@ Public Class PurchaseOrder
 
     Public Overrides Sub Delete(ByVal entityId As Integer)
         If WebServiceMode Then
-            Using webBusinessObject As New StruMISWebClient.Purchasing.PurchaseOrder(StrumisWebServiceUrl, UserName, AuthenticationToken)
+            Using webBusinessObject As New BrivoRixWebClient.Purchasing.PurchaseOrder(StrumisWebServiceUrl, UserName, AuthenticationToken)
                 webBusinessObject.Delete(entityId)
             End Using
         Else

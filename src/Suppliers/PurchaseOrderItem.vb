@@ -187,7 +187,7 @@ Namespace Suppliers
 			Dim tobjDataSet As DataSet
 
 			If Me.WebServiceMode Then
-				Using webClient As New StruMISWebClient.Purchasing.PurchaseOrder(StrumisWebServiceUrl, UserName, AuthenticationToken)
+				Using webClient As New BrivoRixWebClient.Purchasing.PurchaseOrder(StrumisWebServiceUrl, UserName, AuthenticationToken)
 					tobjDataSet = webClient.PurchaseOrderItem_GetByID(tintEntityID, PurchaseOrderDataSet)
 				End Using
 				mPurchaseOrderItemID = tintEntityID
@@ -223,7 +223,7 @@ Namespace Suppliers
 		Public Overrides Sub Update(ByVal tobjDataSet As Object)
 			' The web service branch does not refresh the ids or ExcessLineCreated.
 			If Me.WebServiceMode Then
-				Using webClient As New StruMISWebClient.Purchasing.PurchaseOrder(StrumisWebServiceUrl, UserName, AuthenticationToken)
+				Using webClient As New BrivoRixWebClient.Purchasing.PurchaseOrder(StrumisWebServiceUrl, UserName, AuthenticationToken)
 					webClient.PruchaseOrderItem_Update(tobjDataSet, PurchaseOrderDataSet)
 				End Using
 			Else
@@ -251,7 +251,7 @@ Namespace Suppliers
 
 		Public Overrides Function Insert(ByVal tobjDataSet As DataSet) As Integer
 			If Me.WebServiceMode Then
-				Using webClient As New StruMISWebClient.Purchasing.PurchaseOrder(StrumisWebServiceUrl, UserName, AuthenticationToken)
+				Using webClient As New BrivoRixWebClient.Purchasing.PurchaseOrder(StrumisWebServiceUrl, UserName, AuthenticationToken)
 					mPurchaseOrderItemID = webClient.PurchaseOrderItem_Insert(tobjDataSet, PurchaseOrderDataSet)
 				End Using
 			Else
@@ -285,7 +285,7 @@ Namespace Suppliers
 
 		Public Overrides Sub Delete(ByVal dataSet As Object)
 			If Me.WebServiceMode Then
-				Using webClient = New StruMISWebClient.Purchasing.PurchaseOrder(StrumisWebServiceUrl, UserName, AuthenticationToken)
+				Using webClient = New BrivoRixWebClient.Purchasing.PurchaseOrder(StrumisWebServiceUrl, UserName, AuthenticationToken)
 					webClient.PurchaseOrderItem_Delete(dataSet, PurchaseOrderDataSet)
 				End Using
 			Else

@@ -65,8 +65,8 @@ Public Class CostCentre
         If WebServiceMode Then
             ' A new client is created and disposed on every call, so nothing is kept between
             ' calls.
-            Using webService = New StruMISWebClient.SystemManagement.CostCentre(StrumisWebServiceUrl, UserName, AuthenticationToken)
-                Return DirectCast(webService, StruMISWebClient.BaseClasses.Entity).GetById(id)
+            Using webService = New BrivoRixWebClient.SystemManagement.CostCentre(StrumisWebServiceUrl, UserName, AuthenticationToken)
+                Return DirectCast(webService, BrivoRixWebClient.BaseClasses.Entity).GetById(id)
             End Using
         Else
             Return MyBase.GetByID(id, tblnCancelRecentlyUsed, strRunAsUser)
@@ -79,8 +79,8 @@ Public Class CostCentre
 
     Public Overrides Function Search(ByVal tarrParameters() As Object) As System.Data.DataSet
         If WebServiceMode Then
-            Using webService = New StruMISWebClient.SystemManagement.CostCentre(StrumisWebServiceUrl, UserName, AuthenticationToken)
-                Return DirectCast(webService, StruMISWebClient.BaseClasses.Entity).Search(tarrParameters)
+            Using webService = New BrivoRixWebClient.SystemManagement.CostCentre(StrumisWebServiceUrl, UserName, AuthenticationToken)
+                Return DirectCast(webService, BrivoRixWebClient.BaseClasses.Entity).Search(tarrParameters)
             End Using
         Else
             Return MyBase.Search(tarrParameters)
@@ -93,10 +93,10 @@ Public Class CostCentre
 
     Public Overrides Sub Update(ByVal dataSet As Object)
         If WebServiceMode Then
-            Using webService = New StruMISWebClient.SystemManagement.CostCentre(StrumisWebServiceUrl, UserName, AuthenticationToken)
+            Using webService = New BrivoRixWebClient.SystemManagement.CostCentre(StrumisWebServiceUrl, UserName, AuthenticationToken)
                 ' The id comes from CostCentreId in the first row of the CostCentre table. Without
                 ' that table, or with no rows in it, this throws.
-                DirectCast(webService, StruMISWebClient.BaseClasses.Entity).Update(CInt(CType(dataSet, System.Data.DataSet).Tables("CostCentre").Rows(0).Item("CostCentreId")), CType(dataSet, System.Data.DataSet))
+                DirectCast(webService, BrivoRixWebClient.BaseClasses.Entity).Update(CInt(CType(dataSet, System.Data.DataSet).Tables("CostCentre").Rows(0).Item("CostCentreId")), CType(dataSet, System.Data.DataSet))
             End Using
         Else
             MyBase.Update(dataSet)
@@ -109,8 +109,8 @@ Public Class CostCentre
 
     Public Overrides Function Insert(ByVal dataSet As System.Data.DataSet) As Integer
         If WebServiceMode Then
-            Using webService = New StruMISWebClient.SystemManagement.CostCentre(StrumisWebServiceUrl, UserName, AuthenticationToken)
-                Return DirectCast(webService, StruMISWebClient.BaseClasses.Entity).Insert(dataSet)
+            Using webService = New BrivoRixWebClient.SystemManagement.CostCentre(StrumisWebServiceUrl, UserName, AuthenticationToken)
+                Return DirectCast(webService, BrivoRixWebClient.BaseClasses.Entity).Insert(dataSet)
             End Using
         Else
             Return MyBase.Insert(dataSet)
@@ -133,8 +133,8 @@ Public Class CostCentre
 
     Public Overrides Sub Delete(ByVal entityId As Integer)
         If WebServiceMode Then
-            Using webService = New StruMISWebClient.SystemManagement.CostCentre(StrumisWebServiceUrl, UserName, AuthenticationToken)
-                DirectCast(webService, StruMISWebClient.BaseClasses.Entity).Delete(entityId)
+            Using webService = New BrivoRixWebClient.SystemManagement.CostCentre(StrumisWebServiceUrl, UserName, AuthenticationToken)
+                DirectCast(webService, BrivoRixWebClient.BaseClasses.Entity).Delete(entityId)
             End Using
         Else
             MyBase.Delete(entityId)
