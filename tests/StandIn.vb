@@ -25,9 +25,8 @@ Public Module StandIn
         Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
         probe.Stop()
         Dim exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "RemoteConnection.exe")
-        Dim info As New ProcessStartInfo("mono", """" & exe & """ " & port & " ""feedback=" & FeedbackFolder & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim info As New ProcessStartInfo("mono", """" & exe & """ " & port & " parent=" & Diagnostics.Process.GetCurrentProcess().Id & " ""feedback=" & FeedbackFolder & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Dim process = Diagnostics.Process.Start(info)
-        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() If Not process.HasExited Then process.Kill()
         process.StandardOutput.ReadLine()
         Return "http://127.0.0.1:" & port & "/RemoteConnection.asmx"
     End Function

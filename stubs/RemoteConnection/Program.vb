@@ -2,7 +2,7 @@
 ' not the real stored procedures. It serves the operations of src/SelvaTo/Reference.vb on 127.0.0.1
 ' and answers each command from tables held in memory (see Store.vb).
 ' Requests to CustomerService.asmx go to the customer feedback stand-in (Feedback.vb).
-' Start: RemoteConnection.exe PORT [compression=true|false] [data=DataSet.xml] [feedback=DIR]
+' Start: RemoteConnection.exe PORT [compression=true|false] [data=DataSet.xml] [feedback=DIR] [parent=PID]
 Imports System.IO
 Imports System.IO.Compression
 Imports System.Net
@@ -24,6 +24,7 @@ Module Program
                 Case "compression" : UseCompression = Boolean.Parse(pair(1))
                 Case "data" : Store.Load(File.ReadAllText(pair(1)))
                 Case "feedback" : Feedback.Folder = pair(1)
+                Case "parent" : WatchParent(Integer.Parse(pair(1)))
             End Select
         Next
         Dim listener As New HttpListener()
@@ -40,6 +41,17 @@ Module Program
         End While
         Return 0
     End Function
+
+    ''' <summary>Ends this program once the process that started it is gone.</summary>
+    Private Sub WatchParent(id As Integer)
+        Dim watcher As New Threading.Thread(Sub()
+                                                While Directory.Exists("/proc/" & id)
+                                                    Threading.Thread.Sleep(1000)
+                                                End While
+                                                Environment.Exit(0)
+                                            End Sub) With {.IsBackground = True}
+        watcher.Start()
+    End Sub
 
     Private Sub Handle(context As HttpListenerContext)
         Dim request As New XmlDocument()
