@@ -1,5 +1,5 @@
 ''' <summary>CON jobs: contracts, change orders, budgets, batches, lots and paint finishes.</summary>
-Public Class ContractTests
+Partial Public Class ContractTests
     Private Shared Function T(name As String, columns As String, ParamArray rows()() As Object) As DataTable
         Return StandIn.MakeTable(name, columns, rows)
     End Function
@@ -11,7 +11,7 @@ Public Class ContractTests
     End Function
 
     ''' <summary>Loads the tables as the answers of one procedure: p_x, p_x_2, p_x_3 ...</summary>
-    Friend Shared Sub Answers(procedure As String, ParamArray tables() As DataTable)
+    Private Shared Sub Answers(procedure As String, ParamArray tables() As DataTable)
         For i = 0 To tables.Length - 1
             tables(i).TableName = procedure & If(i = 0, "", "_" & (i + 1))
         Next
@@ -22,7 +22,7 @@ Public Class ContractTests
     ''' Runs the CRUD verbs a class configures (procedure = prefix_verb) and checks the procedures
     ''' reached and the aliases its results take (aliases: first, second, search).
     ''' </summary>
-    Friend Shared Sub Crud(obj As Base.BaseBusinessObject, prefix As String, aliases As String, verbs As String)
+    Private Shared Sub Crud(obj As Base.BaseBusinessObject, prefix As String, aliases As String, verbs As String)
         StandIn.Reset()
         Dim names = aliases.Split(","c)
         Answers(prefix & "_getbyid", T("", "A", {1}), T("", "B", {2}))
