@@ -187,8 +187,7 @@ Partial Public Class ContractTests
         args = Sent("p_obj_contractnesting_manualcut_insert")
         Assert.Equal({"12", "1", "6"}, {args("@ReqSequenceID"), args("@IgnoreChecks"), args("@NestResultID")})
         Assert.False(args.ContainsKey("@NewLinkID"))
-        ' The stand-in's *_update rule needs an @XML this procedure does not take, so the call fails there.
-        Assert.Contains("@XML", Assert.ThrowsAny(Of Exception)(Sub() cut.Update(ContractManagement.ContractManualCutting.enuNestSourceType.PrelimListing, "S1", 20, 6, True, 1)).Message)
+        RefusedForXml(Sub() cut.Update(ContractManagement.ContractManualCutting.enuNestSourceType.PrelimListing, "S1", 20, 6, True, 1))
         Assert.Equal({"1", "0"}, {Sent("p_obj_contractnesting_manualcut_update")("@Cancel"), Sent("p_obj_contractnesting_manualcut_update")("@IsDetailed")})
         cut.Delete("S1", False, 1, pStockID:=0)
         args = Sent("p_obj_contractnesting_manualcut_deletebyid")

@@ -33,7 +33,9 @@ Partial Public Class ContractTests
                 Case "insert" : Assert.Equal(1, obj.Insert(data))
                 Case "update" : obj.Update(data)
                 Case "delete" : obj.Delete(CObj(data))
-                Case "deletebyid" : obj.Delete(7)
+                Case "deletebyid"
+                    obj.Delete(7)
+                    Assert.Equal("7", Sent(prefix & "_" & verb)("@id"))
                 Case "search" : Assert.Equal(names(2), obj.Search({5, DBNull.Value, "x"}).Tables(0).TableName)
                 Case "getbyid"
                     Dim byId = obj.GetByID(4)
@@ -42,7 +44,14 @@ Partial Public Class ContractTests
             End Select
         Next
         Assert.Equal(verbs.Split(","c).Select(Function(v) prefix.ToLowerInvariant() & "_" & v), StandIn.Procedures().Select(Function(p) p.ToLowerInvariant()))
-        If verbs.Contains("deletebyid") Then Assert.Equal("7", StandIn.Sent(prefix & "_deletebyid")("@id"))
+    End Sub
+
+    ''' <summary>
+    ''' The stand-in's *_insert/_update/_delete rules read an @XML that some of these procedures do
+    ''' not take: such a call is recorded, then refused there.
+    ''' </summary>
+    Private Shared Sub RefusedForXml(action As Action)
+        Assert.Contains("'@XML'", Assert.ThrowsAny(Of Exception)(action).Message)
     End Sub
 
     Private Shared Function Sent(procedure As String) As Dictionary(Of String, String)

@@ -422,7 +422,7 @@ Namespace ContractManagement.Preliminary
             Dim objDataBase As New Database("p_obj_contract_prelimlisting_import_estimate", ConnectString, True, False, True)
             objDataBase.Add("@UserName", UserName)
             objDataBase.Add("@ID", tintContractListingID)
-            objDataBase.Add("@estimateid ", tintEstimateID)
+            objDataBase.Add("@estimateid", tintEstimateID)
             objDataBase.Add("@phaseid", tintPhaseID)
             objDataBase.Add("@listid", tintListID)
             objDataBase.Add("@automarking", tintAutoMarking)
