@@ -54,6 +54,17 @@ Partial Public Class ContractTests
         Assert.Contains("'@XML'", Assert.ThrowsAny(Of Exception)(action).Message)
     End Sub
 
+    Private Const N As String = "p_obj_contractnesting_", P As String = "p_obj_contract_prelimlisting_", CL As String = "p_obj_customer_listing_", B As String = "p_obj_contractbudget_"
+
+    Private Shared Function Pick(sent As Dictionary(Of String, String), ParamArray names() As String) As String()
+        Return names.Select(Function(n) sent(n)).ToArray()
+    End Function
+
+    ''' <summary>The named parameters of the last call of a procedure, in order.</summary>
+    Private Shared Function SentValues(procedure As String, ParamArray names() As String) As String()
+        Return Pick(StandIn.Sent(procedure), names)
+    End Function
+
     Private Shared Function Sent(procedure As String) As Dictionary(Of String, String)
         Return StandIn.Sent(procedure)
     End Function
@@ -156,7 +167,7 @@ Partial Public Class ContractTests
         Answers("p_obj_contract_getreportmodules", T("", "ModuleID", {4}))
         Dim contract As New ContractManagement.Contract("tester", StandIn.Url)
         Assert.Equal(2, contract.GetContractReports(4, 3, True).Tables(0).Rows.Count)
-        Assert.Equal({"4", "3", "1"}, {Sent("p_obj_contract_getreports")("@ModuleID"), Sent("p_obj_contract_getreports")("@ContractID"), Sent("p_obj_contract_getreports")("@MyReports")})
+        Assert.Equal({"4", "3", "1"}, SentValues("p_obj_contract_getreports", "@ModuleID", "@ContractID", "@MyReports"))
         Assert.Equal(4, contract.GetContractReportsModules(3, False).Tables(0).Rows(0)(0))
         Assert.Equal("0", Sent("p_obj_contract_getreportmodules")("@MyReports"))
     End Sub
@@ -216,7 +227,7 @@ Partial Public Class ContractTests
         Dim allocation As New ContractManagement.Allocation("tester", StandIn.Url)
         Assert.Equal(9, allocation.Insert(2, 5, 4, 1, 12, 3, 7))
         Dim args = Sent("p_obj_itemreservation_reserve")
-        Assert.Equal({"0", "2", "5", "4", "1", "7"}, {args("@ItemReservationID"), args("@ReservationType"), args("@Qty_Ordered"), args("@Qty_Allocated"), args("@Qty_Welded"), args("@ItemTypeID")})
+        Assert.Equal({"0", "2", "5", "4", "1", "7"}, Pick(args, "@ItemReservationID", "@ReservationType", "@Qty_Ordered", "@Qty_Allocated", "@Qty_Welded", "@ItemTypeID"))
         Assert.Equal("<ContractPhase><ContractID>12</ContractID><PhaseID>3</PhaseID></ContractPhase>", args("@ContractPhase"))
         Dim byId = allocation.GetByID(10)
         Assert.Equal("AllocationObject", byId.DataSetName)
@@ -271,38 +282,38 @@ Partial Public Class ContractTests
     ' CON-10
     <Fact>
     Public Sub Budgets_CrudRevisionsCostCodesAndReports()
-        Crud(New ContractManagement.ContractBudgetManualPosting("tester", StandIn.Url), "p_obj_contractbudget_manualposting", "ContractBudgetTransactions,ContractBudgetTransactions_Meta", "insert,update,delete,getbyid,deletebyid")
+        Crud(New ContractManagement.ContractBudgetManualPosting("tester", StandIn.Url), B & "manualposting", "ContractBudgetTransactions,ContractBudgetTransactions_Meta", "insert,update,delete,getbyid,deletebyid")
         Dim budget As New ContractManagement.ContractBudget("tester", StandIn.Url)
         Crud(budget, "p_obj_contractbudget", "ContractBudget,ContractBudget_Meta,ContractBudget", "insert,update,delete,search,getbyid,deletebyid")
 
         StandIn.Reset()
-        Answers("p_obj_contractbudget_get_revisions", T("", "Revision", {1}, {2}))
-        Answers("p_obj_contractbudget_get_costcodes", T("", "CostCodeID", {4}))
-        Answers("p_obj_contractbudget_get_defaultestimate", T("", "EstimateID", {6}))
+        Answers(B & "get_revisions", T("", "Revision", {1}, {2}))
+        Answers(B & "get_costcodes", T("", "CostCodeID", {4}))
+        Answers(B & "get_defaultestimate", T("", "EstimateID", {6}))
         Assert.Equal("ContractBudgetObject", budget.GetRevisions(3).DataSetName)
-        Assert.Equal("3", Sent("p_obj_contractbudget_get_revisions")("@id"))
+        Assert.Equal("3", Sent(B & "get_revisions")("@id"))
         budget.ChangeRevisions(5, Ds(T("Lines", "Revision", {2})), 1)
-        Assert.Equal("1", Sent("p_obj_contractbudget_change_revisions")("@BudgetTransactionTypeID"))
+        Assert.Equal("1", Sent(B & "change_revisions")("@BudgetTransactionTypeID"))
         Dim codes = Ds(T("Lines", "CostCodeID,Amount", {4, 10.5}, {5, 2.0}))
         budget.AddCostCodes(5, 2, codes)
         budget.EditCostCodes(5, codes)
         budget.DeleteCostCodes(5, codes)
-        Assert.Contains("<Amount>10.5</Amount>", Sent("p_obj_contractbudget_edit_costcodes")("@XML"))
+        Assert.Contains("<Amount>10.5</Amount>", Sent(B & "edit_costcodes")("@XML"))
         Dim got = budget.GetCostCodes(5, 2, 4)
         Assert.Equal({"ContractBudgetObject", "ContractBudget"}, {got.DataSetName, got.Tables(0).TableName})
-        Assert.Equal({"5", "0", "1", "4"}, {Sent("p_obj_contractbudget_get_costcodes")("@contractbudgetid"), Sent("p_obj_contractbudget_get_costcodes")("@EstimateID"), Sent("p_obj_contractbudget_get_costcodes")("@BreakdownOverPeriod"), Sent("p_obj_contractbudget_get_costcodes")("@CostCodeID")})
+        Assert.Equal({"5", "0", "1", "4"}, SentValues(B & "get_costcodes", "@contractbudgetid", "@EstimateID", "@BreakdownOverPeriod", "@CostCodeID"))
         Assert.Equal(6, budget.GetDefaultEsimate(5).Tables(0).Rows(0)(0))
         budget.UpdateEstimateTotals(5, 2)
-        Assert.Equal("2", Sent("p_obj_contractbudget_update_estimate_totals")("@BreakdownOverPeriod"))
+        Assert.Equal("2", Sent(B & "update_estimate_totals")("@BreakdownOverPeriod"))
 
         Dim reports As New Dictionary(Of String, Func(Of DataSet)) From {
-            {"p_obj_contractbudget_get_overview|BudgetOverview", Function() budget.GetBudgetOverview(5, True)},
-            {"p_obj_contractbudget_get_purchase_order_items|BudgetPurchaseOrderListing", Function() budget.GetBudgetPurchaseOrderListing(5, True)},
-            {"p_obj_contractbudget_get_sales_order_items|BudgetSalesOrderListing", Function() budget.GetBudgetSalesOrderListing(5, True)},
-            {"p_obj_contractbudget_get_inventory_transactions|BudgetInventoryTransactions", Function() budget.GetBudgetInventoryTransactions(5, True)},
-            {"p_obj_contractbudget_get_manual_postings|BudgetManualPostings", Function() budget.GetBudgetManualPostings(5, True)},
-            {"p_obj_contractbudget_get_employee_timesheets|BudgetEmployeeTimesheets", Function() budget.GetBudgetEmployeeTimesheets(5, True)},
-            {"p_obj_contractbudget_get_graph_data|BudgetGraphview", Function() budget.GetBudgetGraphview(5, True)}}
+            {B & "get_overview|BudgetOverview", Function() budget.GetBudgetOverview(5, True)},
+            {B & "get_purchase_order_items|BudgetPurchaseOrderListing", Function() budget.GetBudgetPurchaseOrderListing(5, True)},
+            {B & "get_sales_order_items|BudgetSalesOrderListing", Function() budget.GetBudgetSalesOrderListing(5, True)},
+            {B & "get_inventory_transactions|BudgetInventoryTransactions", Function() budget.GetBudgetInventoryTransactions(5, True)},
+            {B & "get_manual_postings|BudgetManualPostings", Function() budget.GetBudgetManualPostings(5, True)},
+            {B & "get_employee_timesheets|BudgetEmployeeTimesheets", Function() budget.GetBudgetEmployeeTimesheets(5, True)},
+            {B & "get_graph_data|BudgetGraphview", Function() budget.GetBudgetGraphview(5, True)}}
         For Each entry In reports
             Dim parts = entry.Key.Split("|"c)
             Answers(parts(0), T("", "Amount", {1.5}, {2.5}))
@@ -321,13 +332,13 @@ Partial Public Class ContractTests
         Dim revisions = Ds(T("Lines", "Revision", {2}))
         budget.ChangeRevisions(5, revisions, 1)
         Assert.Equal("RevisionChange", revisions.Tables(0).TableName)
-        Assert.Contains("<RevisionChange>", Sent("p_obj_contractbudget_change_revisions")("@XML"))
+        Assert.Contains("<RevisionChange>", Sent(B & "change_revisions")("@XML"))
         Dim codes = Ds(T("Lines", "CostCodeID", {4}))
         budget.DeleteCostCodes(5, codes)
-        Assert.Contains("<Lines>", Sent("p_obj_contractbudget_delete_costcodes_XML")("@XML"))
+        Assert.Contains("<Lines>", Sent(B & "delete_costcodes_XML")("@XML"))
         budget.AddCostCodes(5, 2, codes)
         Assert.Equal("CostCodes", codes.Tables(0).TableName)
-        Assert.Contains("<CostCodes>", Sent("p_obj_contractbudget_add_costcodes")("@XML"))
+        Assert.Contains("<CostCodes>", Sent(B & "add_costcodes")("@XML"))
     End Sub
 
     ' CON-11
