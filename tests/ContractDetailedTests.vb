@@ -21,7 +21,7 @@ Partial Public Class ContractTests
         Assert.Equal("2 marks renamed", warning)
         Assert.Equal("ContractDetailedCADListing_Meta", listing.CADListingGet(3, "g").Tables(1).TableName)
         Assert.Equal(0, listing.CADListingGet(3, "g", True))
-        RefusedForXml(Sub() listing.CADListingDelete("g", 5, True))
+        listing.CADListingDelete("g", 5, True)
         Assert.Equal({"5", "1"}, SentValues(D & "cadlisting_delete", "@ID", "@New"))
         listing.CADListingRevalidateMarks("g", 3, items, True, Nothing)
         Assert.Contains("<Mark>A2</Mark>", Sent(D & "cadlisting_revalidatemark")("@XML"))

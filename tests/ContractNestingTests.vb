@@ -187,7 +187,7 @@ Partial Public Class ContractTests
         args = Sent(N & "manualcut_insert")
         Assert.Equal({"12", "1", "6"}, Pick(args, "@ReqSequenceID", "@IgnoreChecks", "@NestResultID"))
         Assert.False(args.ContainsKey("@NewLinkID"))
-        RefusedForXml(Sub() cut.Update(ContractManagement.ContractManualCutting.enuNestSourceType.PrelimListing, "S1", 20, 6, True, 1))
+        cut.Update(ContractManagement.ContractManualCutting.enuNestSourceType.PrelimListing, "S1", 20, 6, True, 1)
         Assert.Equal({"1", "0"}, SentValues(N & "manualcut_update", "@Cancel", "@IsDetailed"))
         cut.Delete("S1", False, 1, pStockID:=0)
         args = Sent(N & "manualcut_deletebyid")

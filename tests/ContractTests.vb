@@ -46,14 +46,6 @@ Partial Public Class ContractTests
         Assert.Equal(verbs.Split(","c).Select(Function(v) prefix.ToLowerInvariant() & "_" & v), StandIn.Procedures().Select(Function(p) p.ToLowerInvariant()))
     End Sub
 
-    ''' <summary>
-    ''' The stand-in's *_insert/_update/_delete rules read an @XML that some of these procedures do
-    ''' not take: such a call is recorded, then refused there.
-    ''' </summary>
-    Private Shared Sub RefusedForXml(action As Action)
-        Assert.Contains("'@XML'", Assert.ThrowsAny(Of Exception)(action).Message)
-    End Sub
-
     Private Const N As String = "p_obj_contractnesting_", P As String = "p_obj_contract_prelimlisting_", CL As String = "p_obj_customer_listing_", B As String = "p_obj_contractbudget_"
 
     Private Shared Function Pick(sent As Dictionary(Of String, String), ParamArray names() As String) As String()

@@ -13,7 +13,7 @@ Public Class DocumentTests
         StandIn.Reset()
         StandIn.Load(StandIn.MakeTable("p_obj_document_new_revision", "Code", {"C"}))
         Dim docs As New Document("tester", StandIn.Url)
-        SentOnly(Sub() docs.AddRevised(3, 4, 5, 6, "a.dwg", "jo", "moved grid", "120", "2026-01-02", "2026-01-03"))
+        docs.AddRevised(3, 4, 5, 6, "a.dwg", "jo", "moved grid", "120", "2026-01-02", "2026-01-03")
         Expect("p_obj_document_revisor_update", "@documentID=3;@documentrevisionID=4;@revisioncodeID=5;@statusID=6;@filename=a.dwg;@revisedby=jo;@filesize=120;@fileupdatedon=2026-01-03")
         Assert.Equal("C", docs.GetNewRevision(" B "))
         Expect("p_obj_document_new_revision", "@CurrentRevisionCode=B")
@@ -32,7 +32,7 @@ Public Class DocumentTests
         Dim source = IO.Path.Combine(dir, "plan.dwg")
         IO.File.WriteAllText(source, "drawing bytes")
         Dim docs As New Document("tester", StandIn.Url)
-        SentOnly(Sub() docs.InsertFile(5, source))
+        docs.InsertFile(5, source)
         Expect("p_obj_document_file_insert", "@ID=5;@filename=plan.dwg")
         Dim packed = Convert.FromBase64String(StandIn.Sent("p_obj_document_file_insert")("@File"))
         StandIn.Load(StandIn.MakeTable("p_obj_document_file_get", "DocumentRevisionID,FileName,File", {5, "plan.dwg", packed}),
@@ -145,9 +145,9 @@ Public Class DocumentTests
         Expect("p_obj_document_interface_parse", "@contractID=9;@documentinterfaceID=1;@revisionIndex=2;@revisionFileSize=3;@revisionDate=4;@sessionGUID=guid-1")
         Assert.Equal("DocumentInterfaceParse", face.UpdateInterfaceParse("<Docs/>", 2, 3, 4, 9, "guid-1").Tables(0).TableName)
         Expect("p_obj_document_interface_parse_update", "@revisionIndex=2;@contractID=9;@sessionGUID=guid-1")
-        SentOnly(Sub() face.FinishImport(9, "guid-1", True, "/store", 3))
+        face.FinishImport(9, "guid-1", True, "/store", 3)
         Expect("p_obj_document_interface_parse_insert", "@contractID=9;@sessionGUID=guid-1;@updatedates=1;@importNumber=3")
-        SentOnly(Sub() face.ClearImport("guid-1"))
+        face.ClearImport("guid-1")
         Expect("p_obj_document_interface_parse_delete", "@sessionGUID=guid-1")
         face.SaveLastImportPath(1, "/in/docs.xml")
         Expect("p_obj_document_interface_save_path", "@DocumentInterfaceID=1;@FilePath=/in/docs.xml")
@@ -249,7 +249,7 @@ Public Class DocumentTests
         Expect("p_obj_document_rfi_wizard", "@name=RFI-2;@Subject=Beam clash;@ResponseDate=2026-03-04T00:00:00;@ContractID=9;@ChangeOrderID=6")
         Assert.False(StandIn.Sent("p_obj_document_rfi_wizard").ContainsKey("@LabelID"))
         Assert.Equal("B", rfis.GetNewRevision("A "))
-        SentOnly(Sub() rfis.AddRevised(1, 2, 3, "jo", "answered"))
+        rfis.AddRevised(1, 2, 3, "jo", "answered")
         Expect("p_obj_document_rfi_revisor_update", "@documentTransmittalID=1;@documentTransmittalrevisionID=2;@revisioncodeID=3;@revisedby=jo")
         rfis.DeleteRevision(2)
         Expect("p_obj_document_transmittal_deletebyid", "@transmittalRevisionID=2")
@@ -372,17 +372,6 @@ Public Class DocumentTests
             Expect(proc, "@SystemObjectName=" & udfName)
         Next
         Assert.Equal(alias1, item.GetBusinessObjectName)
-    End Sub
-
-    ''' <summary>
-    ''' The stand-in reads @XML for every procedure ending _insert, _update or _delete, and faults
-    ''' on those that send none; it records the call first, so its parameters can still be checked.
-    ''' </summary>
-    Friend Shared Sub SentOnly(action As Action)
-        Try
-            action()
-        Catch ex As Exception When ex.Message.Contains("'@XML' was not present")
-        End Try
     End Sub
 
     Friend Shared Sub Expect(procedure As String, pairs As String)
