@@ -78,6 +78,7 @@ Public Class TransactionInterfaceScriptObject
     ' Option Strict Off allows this Integer to enum assignment. A number with no matching member
     ' is still stored and falls through every Select Case.
     m_TransactionInterfaceTypeID = pTransactionInterfaceTypeID
+    m_Progress = pProgress
     Me.ApplicationFileName = pApplicationFileName
     Me.FolderName = pFolder
     Me.ExecutableFile = pExecutableFile
