@@ -350,4 +350,56 @@ Public Class SystemSettingsTests
         StandIn.Load(StandIn.MakeTable("p_obj_role_getbyid", "RoleID,Name", {2, "Viewer"}))
         Assert.Equal(0, roles.GetByID(2).Relations.Count)
     End Sub
+
+    <Fact>
+    Public Sub SET13_SystemAdministration_InfoBackupServerAndLicence()
+        StandIn.Reset()
+        StandIn.Load(StandIn.MakeTable("p_obj_system_About", "Version", {"7.2"}),
+                     StandIn.MakeTable("p_obj_systemtools_backup_database", "Result", {"Backup written"}),
+                     StandIn.MakeTable("p_obj_system_details", "Server,Edition", {"db1", "Std"}),
+                     StandIn.MakeTable("master..sp_executesql", "name", {"model"}, {"Zeta"}, {"master"}, {"alpha"}, {"tempdb"}, {"msdb"}),
+                     StandIn.MakeTable("p_sup_get_installation_log", "Version,HotFix", {"7.2", 1}, {"7.2", 2}),
+                     StandIn.MakeTable("p_sup_get_last_installed_version", "Version", {"7.2"}),
+                     StandIn.MakeTable("p_sup_get_server_info", "Name", {"db1"}),
+                     StandIn.MakeTable("p_sup_get_server_info_2", "Drive,FreeMB", {"C", 100}, {"D", 200}),
+                     StandIn.MakeTable("p_obj_Licence_getbyid", "Value,Data", {"Customer", "Test Works  "}),
+                     StandIn.MakeTable("p_obj_Licence_getbyid_2", "Value,Data", {"Site", "North"}),
+                     StandIn.MakeTable("p_obj_systemobject_get_id_from_name", "ID", {42}))
+        Assert.Equal("7.2", New SystemSettings.SystemAbout(Who, StandIn.Url).GetInfo().Tables(0).Rows(0)("Version"))
+        Dim tools As New SystemSettings.SystemTools(Who, StandIn.Url)
+        Assert.Equal("Backup written", tools.BackupDatabase("C:\backup\db.bak"))
+        Dim sent = StandIn.Sent("p_obj_systemtools_backup_database")
+        Assert.Equal({"C:\backup\db.bak", Environment.MachineName}, {sent("@FileName"), sent("@ServerName")})
+
+        ' The licence check stays in force: the stand-in refuses xp_dongle and the refusal reaches the caller.
+        For Each check In {Function() tools.ValidateDongleSecurity(1, "guid-1"), Function() tools.WriteDongleSecurity(2, "guid-2")}
+            Dim refused = Assert.Throws(Of Exception)(check)
+            Assert.Contains("refused", refused.Message)
+        Next
+        Assert.Equal({"master..sp_help", "master..xp_dongle", "master..sp_help", "master..xp_dongle"}, StandIn.Procedures().Skip(2))
+        Assert.Equal({"2", "guid-2"}, {StandIn.Sent("master..xp_dongle")("@progid"), StandIn.Sent("master..xp_dongle")("@guid")})
+
+        Dim grades = TempFile("<Grades><Grade>S355</Grade></Grades>")
+        tools.ImportStruCadGrades(grades, 2)
+        Assert.Equal({"2", "<Grades><Grade>S355</Grade></Grades>"}, {StandIn.Sent("p_obj_systemtools_import_strucad_grades")("@RegionID"),
+                     StandIn.Sent("p_obj_systemtools_import_strucad_grades")("@XML")})
+        IO.File.Delete(grades)
+        Assert.Equal("db1", tools.GetSystemDetails().Tables(0).Rows(0)("Server"))
+        Assert.Equal({"alpha", "Zeta"}, tools.GetServerDatabases().Rows.Cast(Of DataRow).Select(Function(r) r("name")))
+        Assert.Equal("SELECT name FROM master.sys.sysdatabases", StandIn.Sent("master..sp_executesql")("@statement"))
+        Assert.Equal("InstallationLog", tools.GetServerInstallationLog().Tables(0).TableName)
+        tools.GetServerInstallationLog("7.2")
+        Assert.Equal({"@Version"}, StandIn.Sent("p_sup_get_installation_log").Keys)
+        Assert.Equal(2, tools.GetServerInstallationLog("7.2", 2).Tables("InstallationLog").Rows.Count)
+        Assert.Equal("2", StandIn.Sent("p_sup_get_installation_log")("@HotFixVersion"))
+        Assert.Equal("LastInstalled", tools.GetLastInstalled().Tables(0).TableName)
+        Assert.Equal({"ServerInfo", "FixedDriveInfo"}, tools.GetServerInformation().Tables.Cast(Of DataTable).Select(Function(t) t.TableName))
+        Assert.Equal("Test Works", tools.GetLicenceDetails("CUSTOMER"))
+        Assert.Equal("North", tools.GetLicenceDetails("site"))
+        Assert.Equal("", tools.GetLicenceDetails("Seats"))
+        Assert.Equal({"Admin", "0"}, {StandIn.Sent("p_obj_Licence_getbyid")("@UserName"), StandIn.Sent("p_obj_Licence_getbyid")("@id")})
+        Assert.Equal(2, tools.GetLicenceDetails().Tables.Count)
+        Assert.Equal(42, tools.GetBusinessObjectIDFromName("Contract", "ContractObject"))
+        Assert.Equal("ContractObject", StandIn.Sent("p_obj_systemobject_get_id_from_name")("@BusinessObjectName"))
+    End Sub
 End Class

@@ -39,10 +39,10 @@ Namespace SystemSettings
                 If Not IsDBNull(tobjDataSet.Tables(0).Rows(0)("FilePath")) Then
                     mobjDatabase.Add("@FilePath", tobjDataSet.Tables(0).Rows(0)("FilePath"))
                 End If
-                ' The image is blanked only after it has been added as a parameter, so the XML
-                ' does not carry it a second time. The caller's dataset keeps the blank value.
+                ' The image is cleared only after it has been added as a parameter, so the XML
+                ' does not carry it a second time. The caller's dataset keeps the cleared value.
                 If Not IsDBNull(tobjDataSet.Tables(0).Rows(0)("FileImage")) Then
-                    tobjDataSet.Tables(0).Rows(0)("FileImage") = ""
+                    tobjDataSet.Tables(0).Rows(0)("FileImage") = DBNull.Value
                 End If
                 mobjDatabase.Add("@XML", tobjDataSet.GetXml)
 
