@@ -25,6 +25,14 @@ Public Class SystemSettingsInterfaceTests
         Next
     End Sub
 
+    ''' <summary>Runs a call whose reply the stand-in can't give (see the test); its record is what is read.</summary>
+    Private Shared Sub Attempt(action As Action)
+        Try
+            action()
+        Catch ex As Exception
+        End Try
+    End Sub
+
     ''' <summary>What a caller hands the script object as its progress display (late bound).</summary>
     Public Class ProgressShown
         Public Shown As Boolean
@@ -132,5 +140,139 @@ Public Class SystemSettingsInterfaceTests
         StandIn.Load(StandIn.MakeTable("p_obj_SystemUpdate_GetUpdateVersion", "Version"))
         Assert.Equal("0", updates.Getlatestversion(""))
         Assert.False(StandIn.Sent("p_obj_SystemUpdate_GetUpdateVersion").ContainsKey("@Version"))
+    End Sub
+
+    <Fact>
+    Public Sub SET19_InterfaceData_ExportsImportsAndModels()
+        StandIn.Reset()
+        Dim grouped = {"purchaseinvoice", "purchaseorder", "inventorytransactions", "salesinvoice", "employeetimesheet"}
+        For Each kind In grouped
+            LoadSets("p_obj_transactioninterface_gettransactionstoexport_" & kind, 2)
+        Next
+        LoadSets("p_obj_transactioninterface_getmarkitemstoexport_assemblymarks_different_drawings", 2)
+        LoadSets("p_obj_transactioninterface_getinventory", 2)
+        LoadSets("p_obj_transactioninterface_getpurchaseordertoexport_edi", 2)
+        LoadSets("p_obj_transactioninterface_getmillsuppliers", 1)
+        LoadSets("p_obj_transactioninterface_getopenpurchaseorders", 1)
+        LoadSets("p_obj_transactionimport_get_all", 1)
+        LoadSets("p_obj_transactionimport_get_by_type", 1)
+        LoadSets("p_obj_transactionimport_get_by_reference", 1)
+        LoadSets("p_obj_transactionimport_get_by_id", 1)
+        LoadSets("p_obj_transactionimport_purchaseorderupdate_compare", 2)
+        LoadSets("p_obj_transactioninterface_getopen_sds2_models", 1)
+        LoadSets("p_obj_transactioninterface_getopen_advance_steel_models", 1)
+        LoadSets("p_obj_transactioninterface_getopen_detailed_listings", 1)
+        LoadSets("p_obj_transactioninterface_gettransactionstoexport_sds2_status", 5)
+        LoadSets("p_obj_transactioninterface_gettransactionstoexport_advance_steel_status", 2)
+        Dim link As New SystemSettings.TransactionInterface(Who, StandIn.Url)
+
+        Assert.Equal(1, link.Insert(Data(StandIn.MakeTable("TransactionInterface", "Name,Script", {"Sage", "export()"}))))
+        Assert.Equal("export()", StandIn.Sent("p_obj_TransactionInterface_insert")("@Script"))
+        link.Update(Data(StandIn.MakeTable("TransactionInterface", "TransactionInterfaceID,Name,Script", {1, "Sage 50", "export2()"})))
+        Assert.Equal("export2()", StandIn.Sent("p_obj_TransactionInterface_update")("@Script"))
+        For Each result In {link.GetPurchaseInvoiceTransactions(), link.GetPurchaseOrderTransactions(), link.GetInventoryTransactions(),
+                            link.GetSalesInvoiceTransactions(), link.GetTimesheetTransactions(), link.GetCurrentInventory(),
+                            link.GetDetailedListingMarkItems(8, Data(StandIn.MakeTable("Production", "MarkID", {1})))}
+            Assert.Equal({"GroupedData", "UngroupedData"}, Names(result))
+            Assert.Equal(2, result.Tables("UngroupedData").Rows.Count)
+        Next
+        Dim sent = StandIn.Sent("p_obj_transactioninterface_getmarkitemstoexport_assemblymarks_different_drawings")
+        Assert.Equal({"8", "<NewDataSet>"}, {sent("@ContractListingID"), sent("@XML").Substring(0, 12)})
+        link.GetDetailedListingMarkItems(0, Nothing)
+        Assert.Equal({"@UserName"}, StandIn.Sent("p_obj_transactioninterface_getmarkitemstoexport_assemblymarks_different_drawings").Keys)
+
+        link.SetTransactionToExported(31, 4)
+        sent = StandIn.Sent("p_obj_transactioninterface_settransactiontoexported")
+        Assert.Equal({"31", "4"}, {sent("@TransactionID"), sent("@TransactionInterfaceTypeID")})
+        link.IncrementPurchaseOrderEDIAmendment(31)
+        Assert.Equal("31", StandIn.Sent("p_obj_transactioninterface_incrementpurchaseorder_ediamendment")("@ID"))
+        Assert.Equal({"PurchaseOrder", "PurchaseOrderItem"}, Names(link.GetPurchaseOrderForEDI(31)))
+        Assert.Equal("row1", link.GetMillSuppliers().Tables(0).Rows(0)("Name"))
+        Assert.Equal("Table", link.GetOpenPurchaseOrders().Tables(0).TableName)
+
+        Assert.Equal(2, link.RetrieveTransactionImports().Tables(0).Rows.Count)
+        link.RetrieveTransactionImportsByType(6)
+        Assert.Equal("6", StandIn.Sent("p_obj_transactionimport_get_by_type")("@ImportTypeID"))
+        link.RetrieveTransactionImportsByTypeAndReference(6, 0)
+        Assert.Equal("0", StandIn.Sent("p_obj_transactionimport_get_by_reference")("@ReferenceID"))
+        Assert.Equal(2, link.RetrieveTransactionImportByID(5).Tables(0).Rows.Count)
+        Assert.Equal("5", StandIn.Sent("p_obj_transactionimport_get_by_id")("@TransactionImportID"))
+        link.TransactionImportRollReferences(5)
+        Assert.Equal("5", StandIn.Sent("p_obj_transactionimport_rollreference_import")("@TransactionImportID"))
+        link.TransactionImportPOUpdates(5, "<Updates/>")
+        Assert.Equal("<Updates/>", StandIn.Sent("p_obj_transactionimport_purchaseorderupdate_import")("@XML"))
+        link.TransactionImportDelete(5, 6)
+        Assert.Equal({"5", "6"}, {StandIn.Sent("p_obj_transactionimport_deletebyid")("@TransactionImportID"), StandIn.Sent("p_obj_transactionimport_deletebyid")("@ImportTypeID")})
+        Dim match = link.TransactionImportPOMatch(5)
+        Assert.Equal({"PurchaseOrderImports", "PurchaseOrderHeader", "PurchaseOrderMatch"}, {match.DataSetName, match.Tables(0).TableName, match.Tables(1).TableName})
+
+        Assert.Equal(2, link.GetOpenSDS2Models().Tables(0).Rows.Count)
+        Assert.Equal(2, link.GetOpenAdvanceSteelModels().Tables(0).Rows.Count)
+        Assert.Equal(2, link.GetOpenDetailedListings().Tables(0).Rows.Count)
+        Dim sds2 = link.GetSDS2ModelStatus(7)
+        Assert.Equal({"P2_Data_Transfer", "MetaData", "Member", "MemberProperties", "Fabricator", "MemberStatus"}, {sds2.DataSetName}.Concat(Names(sds2)))
+        Assert.Equal("7", StandIn.Sent("p_obj_transactioninterface_gettransactionstoexport_sds2_status")("@ID"))
+        Assert.Equal({"MarkItems", "Table1"}, Names(link.GetAdvanceSteelModelStatus(7)))
+    End Sub
+
+    <Fact>
+    Public Sub SET19_SaveTransactionImport_ReferenceIdElseName()
+        ' The stand-in reads every *_insert as an @XML insert, and this one sends @File: the call is
+        ' recorded, then refused. The parameters it carried are what this test reads.
+        StandIn.Reset()
+        Dim link As New SystemSettings.TransactionInterface(Who, StandIn.Url)
+        Dim file = Data(StandIn.MakeTable("PurchaseOrder", "Reference", {"PO1001"}))
+        Attempt(Sub() link.SaveTransactionImport(file, 6, 0, "PO1001", 0, "po.csv"))
+        Dim sent = StandIn.Sent("p_obj_transactionimport_insert")
+        Assert.Equal({"@UserName", "@ImportTypeID", "@ReferenceName", "@FileName", "@File"}, sent.Keys)
+        Assert.Contains("<Reference>PO1001</Reference>", sent("@File"))
+        Attempt(Sub() link.SaveTransactionImport(file, 6, 42, "PO1001", 9, "po.csv"))
+        sent = StandIn.Sent("p_obj_transactionimport_insert")
+        Assert.Equal({"42", "9"}, {sent("@ReferenceID"), sent("@ReferenceID2")})
+        Assert.False(sent.ContainsKey("@ReferenceName"))
+    End Sub
+
+    <Fact>
+    Public Sub SET20_InterfaceScriptRuns_ByTypeWithProgressAndEdiAmendments()
+        StandIn.Reset()
+        LoadSets("p_obj_transactioninterface_gettransactionstoexport_purchaseinvoice", 2)
+        LoadSets("p_obj_transactioninterface_getpurchaseordertoexport_edi", 2)
+        LoadSets("p_obj_transactioninterface_getmarkitemstoexport_assemblymarks_different_drawings", 2)
+        Dim progress As New ProgressShown()
+        Dim invoices As New SystemSettings.TransactionInterfaceScriptObject(Who, StandIn.Url, 3, 1, progress, "app.exe", "C:\out", "run.exe", "ftp", "pw")
+        Dim export = invoices.GetTransactionsToExport()
+        Assert.Equal(2, export.Tables("UngroupedData").Rows.Count)
+        Assert.True(progress.Shown)
+        Assert.Equal({"2", "2 records to process"}, {progress.MaxProgressValue.ToString(), progress.Status})
+        invoices.SetTransactionToExported(31)
+        Assert.Equal({"31", "1"}, {StandIn.Sent("p_obj_transactioninterface_settransactiontoexported")("@TransactionID"),
+                     StandIn.Sent("p_obj_transactioninterface_settransactiontoexported")("@TransactionInterfaceTypeID")})
+
+        Dim edi As New SystemSettings.TransactionInterfaceScriptObject(Who, StandIn.Url, 3, 5, "app.exe", "C:\out", "run.exe", "ftp", "pw") With {.ReferenceID = 44}
+        Assert.Equal("PurchaseOrder", edi.GetTransactionsToExport().Tables(0).TableName)
+        Assert.Equal("44", StandIn.Sent("p_obj_transactioninterface_getpurchaseordertoexport_edi")("@ID"))
+        Dim before = StandIn.Procedures().Count
+        edi.SetTransactionToExported(44)
+        Assert.Equal({"p_obj_transactioninterface_incrementpurchaseorder_ediamendment"}, StandIn.Procedures().Skip(before))
+
+        Dim listing As New SystemSettings.TransactionInterfaceScriptObject(Who, StandIn.Url, 3, 10, "app.exe", "C:\out", "run.exe", "ftp", "pw") With {.ReferenceID = 8}
+        listing.SetDataset(Data(StandIn.MakeTable("Production", "MarkID", {1})))
+        Assert.Equal("GroupedData", listing.GetTransactionsToExport().Tables(0).TableName)
+        Assert.Contains("<MarkID>1</MarkID>", StandIn.Sent("p_obj_transactioninterface_getmarkitemstoexport_assemblymarks_different_drawings")("@XML"))
+        Dim report As New SystemSettings.TransactionInterfaceScriptObject(Who, StandIn.Url, 3, 14, "app.exe", "C:\out", "run.exe", "ftp", "pw")
+        before = StandIn.Procedures().Count
+        Assert.Null(report.GetTransactionsToExport())
+        Assert.Equal(before, StandIn.Procedures().Count)
+
+        ' The log and the import save are *_insert calls without @XML, which the stand-in records and then refuses.
+        Dim incoming As New SystemSettings.TransactionInterfaceScriptObject(Who, StandIn.Url, 3, 6, "C:\in", "po.csv", "ftp", "pw") With {.ReferenceName = "PO9"}
+        incoming.SetDataset(Data(StandIn.MakeTable("PurchaseOrder", "Reference", {"PO9"})))
+        Attempt(Sub() incoming.SaveImportedDataset())
+        Dim sent = StandIn.Sent("p_obj_transactionimport_insert")
+        Assert.Equal({"6", "PO9", "po.csv"}, {sent("@ImportTypeID"), sent("@ReferenceName"), sent("@FileName")})
+        invoices.LogName = "Run 7"
+        Attempt(Sub() invoices.WriteToTransactionInterfaceLog(31, 2, "rejected"))
+        sent = StandIn.Sent("p_obj_TransactionInterfaceLog_insert")
+        Assert.Equal({"31", "3", "2", "rejected", "Run 7"}, {sent("@TransactionID"), sent("@TransactionInterfaceID"), sent("@LogTypeID"), sent("@LogDetails"), sent("@Name")})
     End Sub
 End Class
