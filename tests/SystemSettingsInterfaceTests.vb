@@ -275,4 +275,155 @@ Public Class SystemSettingsInterfaceTests
         sent = StandIn.Sent("p_obj_TransactionInterfaceLog_insert")
         Assert.Equal({"31", "3", "2", "rejected", "Run 7"}, {sent("@TransactionID"), sent("@TransactionInterfaceID"), sent("@LogTypeID"), sent("@LogDetails"), sent("@Name")})
     End Sub
+
+    <Fact>
+    Public Sub SET21_BarcodeProcessing_UploadsRfAndInventory()
+        StandIn.Reset()
+        LoadSets("p_obj_barcode_upload_get", 3)
+        LoadSets("p_obj_barcode_rf_validate", 4)
+        StandIn.Load(StandIn.MakeTable("p_obj_barcode_rf_progress", "Step", {3}))
+        LoadSets("p_obj_barcode_rf_add_item_to_delivery_note", 1)
+        StandIn.Load(StandIn.MakeTable("p_obj_inventory_barcode_get", "ID,Bar", {1, "B1"}, {2, "B2"}),
+                     StandIn.MakeTable("p_obj_inventory_barcode_get_2", "ID,Mark", {1, "M1"}, {1, "M2"}, {2, "M3"}))
+        Dim barcodes As New SystemSettings.BarcodeInterface(Who, StandIn.Url)
+        barcodes.Update(Data(StandIn.MakeTable("BarcodeInterface", "BarcodeInterfaceID,Name,Script", {1, "RF", "read()"})))
+        Assert.Equal("read()", StandIn.Sent("p_obj_BarcodeInterface_update")("@Script"))
+        Dim scans = Data(StandIn.MakeTable("Barcode", "Code", {"A1"}, {"A2"}), StandIn.MakeTable("Barcode_Meta", "F", {"x"}))
+        barcodes.BarcodeListingParse(scans, "g-1", 2, 3)
+        Dim sent = StandIn.Sent("p_obj_barcode_upload_parse")
+        Assert.Equal({"2", "g-1", "3"}, {sent("@BarcodeInterfaceID"), sent("@SessionGuid"), sent("@ProcessingOptions")})
+        Assert.DoesNotContain("_Meta", sent("@XML"))
+        Assert.Equal({"BarcodeUploads", "BarcodeUploads_Meta", "RecordTypeCounts"}, Names(barcodes.BarcodeListingGet("g-1", True)))
+        Assert.Equal("1", StandIn.Sent("p_obj_barcode_upload_get")("@GetUnprocessedItems"))
+        barcodes.BarcodeListingMove(scans, "g-1", 1)
+        Assert.Equal({"@username", "@XML", "@SessionGUID", "@ProcessingOptions", "@IgnoreInvalidProcesses"}, StandIn.Sent("p_obj_barcode_upload_move").Keys)
+        barcodes.BarcodeListingMove(scans, "g-1", 1, True, "2026-01-05 08:00")
+        Assert.Equal({"1", "2026-01-05 08:00"}, {StandIn.Sent("p_obj_barcode_upload_move")("@IgnoreInvalidProcesses"), StandIn.Sent("p_obj_barcode_upload_move")("@MovedOn")})
+        barcodes.BarcodeListingRevalidateMarks(2, "g-1", scans, 4)
+        Assert.Equal("4", StandIn.Sent("p_obj_barcode_upload_revalidatemark")("@ProcessingOptions"))
+        Attempt(Sub() barcodes.RemoveTempWizardRecords("g-1")) ' a *_delete without @XML: recorded, then refused by the stand-in
+        Assert.Equal("g-1", StandIn.Sent("p_obj_barcode_upload_delete")("@SessionGUID"))
+
+        Assert.Equal({"ReturnValue", "Processes", "ProposedMovements", "MarkItemDetails"}, Names(barcodes.RFBarcodingValidate("g-2", "M100", 5, "2026-01-05 08:00", 1)))
+        sent = StandIn.Sent("p_obj_barcode_rf_validate")
+        Assert.Equal({"M100", "5", "1"}, {sent("@Barcode"), sent("@EmployeeID"), sent("@ProposedMovementChildren")})
+        Assert.Equal(3, barcodes.RFBarcodingProgress("g-2", 1))
+        Assert.Equal("ReturnValue", barcodes.RFAddItemToDeliveryNote(6, 7, 8).Tables(0).TableName)
+        Assert.Equal({"6", "7", "8"}, {StandIn.Sent("p_obj_barcode_rf_add_item_to_delivery_note")("@PWOCID"),
+                     StandIn.Sent("p_obj_barcode_rf_add_item_to_delivery_note")("@NoteID"), StandIn.Sent("p_obj_barcode_rf_add_item_to_delivery_note")("@ProcessID")})
+
+        barcodes.InventoryBarcodeListingParse(Data(StandIn.MakeTable("InventoryBar", "Code", {"B1"})), "g-3", 2)
+        Assert.Equal({"2", "g-3"}, {StandIn.Sent("p_obj_inventory_barcode_parse")("@BarcodeInterfaceID"), StandIn.Sent("p_obj_inventory_barcode_parse")("@SessionGuid")})
+        Dim inventory = barcodes.InventoryBarcodeListingGet("g-3")
+        Assert.Equal({"InventoryBar", "MarkItem"}, Names(inventory))
+        Assert.Equal(2, inventory.Tables("InventoryBar").Rows(0).GetChildRows("MarkItem").Length)
+    End Sub
+
+    <Fact>
+    Public Sub SET22_LoginAndSessions()
+        StandIn.Reset()
+        StandIn.Load(StandIn.MakeTable("p_obj_user_login", "UserID,SessionID", {5, "s-1"}),
+                     StandIn.MakeTable("p_obj_user_get_sessions", "UserID,Machine", {5, "PC1"}, {6, "PC2"}),
+                     StandIn.MakeTable("p_obj_user_get_purchaseorder_limit", "Limit", {5000.0}),
+                     StandIn.MakeTable("p_obj_user_get_authoriser", "UserID,Name", {9, "boss"}))
+        Dim users As New SystemSettings.User(Who, StandIn.Url)
+        Assert.Equal("s-1", users.Login("jo", "secret", 1, "PC1").Tables(0).Rows(0)("SessionID"))
+        Dim sent = StandIn.Sent("p_obj_user_login")
+        Assert.Equal({"jo", "secret", "1", "PC1", "0"}, {sent("@UserName"), sent("@Password"), sent("@Mode"), sent("@MachineName"), sent("@Licences")})
+        users.LoginFailure("jo", 1, "PC1", 3, "Wrong password")
+        Assert.Equal({"3", "Wrong password"}, {StandIn.Sent("p_obj_user_login_failure")("@Licences"), StandIn.Sent("p_obj_user_login_failure")("@Message")})
+        users.Logout("jo", "5", "s-1", "w-1", "17")
+        sent = StandIn.Sent("p_obj_user_logout")
+        Assert.Equal({"5", "s-1", "w-1", "17"}, {sent("@UserID"), sent("@SessionID"), sent("@WSession"), sent("@SessionLogID")})
+        Assert.Equal(2, users.GetSessions().Tables(0).Rows.Count)
+        users.UpdateSession(5, "s-2", "s-1", "w-1", "17", "PC1")
+        sent = StandIn.Sent("p_obj_user_update_session")
+        Assert.Equal({"tester", "5", "s-2", "s-1", "PC1"}, {sent("@UserName"), sent("@id"), sent("@SessionID"), sent("@OldSessionID"), sent("@ComputerName")})
+        Assert.Equal(5000.0, users.GetUsersPurchaseOrderLimit().Tables(0).Rows(0)("Limit"))
+        Assert.Equal("boss", users.GetUsersAuthoriser().Tables(0).Rows(0)("Name"))
+        FailOn("p_obj_user_get_authoriser", "no authoriser")
+        Assert.Null(users.GetUsersAuthoriser())
+        FailOn("p_obj_user_login", "Login failed")
+        Assert.Equal("Login failed", Assert.Throws(Of Exception)(Function() users.Login("jo", "bad", 1, "PC1")).Message)
+    End Sub
+
+    <Fact>
+    Public Sub SET23_UserPermissions_ActionNamesAndRefusals()
+        StandIn.Reset()
+        StandIn.Load(StandIn.MakeTable("p_obj_user_get_systemobject_permissions", "SystemObjectID,Action", {1, "READ"}, {2, "UPDATE"}),
+                     StandIn.MakeTable("p_obj_user_get_allowed_reports", "ReportID", {4}),
+                     StandIn.MakeTable("p_obj_user_get_facilities_by_object", "FacilityID", {1}, {2}),
+                     StandIn.MakeTable("p_obj_user_get_reset_gridlayouts_enabled", "Return", {True}))
+        Dim users As New SystemSettings.User(Who, StandIn.Url)
+        Dim actions = {Base.BaseBusinessObject.enuPermissionType.Administrator, Base.BaseBusinessObject.enuPermissionType.Read,
+                       Base.BaseBusinessObject.enuPermissionType.Insert, Base.BaseBusinessObject.enuPermissionType.Update, Base.BaseBusinessObject.enuPermissionType.Delete}
+        Dim sentActions As New List(Of String)
+        For Each action In actions
+            Assert.True(users.VerifyUserPermissionsBySystemObjectID(5, action))
+            sentActions.Add(StandIn.Sent("p_sup_get_user_object_permissions")("@action"))
+        Next
+        Assert.Equal({"ADMIN", "READ", "INSERT", "UPDATE", "DELETE"}, sentActions)
+        Assert.Equal("5", StandIn.Sent("p_sup_get_user_object_permissions")("@SystemObjectID"))
+        Assert.True(users.VerifyUserPermissionsBySystemObjectID1(5, Base.BaseBusinessObject.enuSystemAction.BackupDatabase))
+        Assert.Equal("BackupDatabase", StandIn.Sent("p_sup_get_user_object_permissions")("@action"))
+        Assert.Equal(2, users.GetAllSystemObjectPermissions().Tables(0).Rows.Count)
+        Assert.Equal(4, users.GetAllReportPermissions().Tables(0).Rows(0)("ReportID"))
+        Assert.Equal(2, users.GetUserFacilitiesBySystemObjectPermission(5, Base.BaseBusinessObject.enuSystemAction.Approve, True).Tables(0).Rows.Count)
+        Dim sent = StandIn.Sent("p_obj_user_get_facilities_by_object")
+        Assert.Equal({"Approve", "1"}, {sent("@action"), sent("@IncludeRead")})
+        Assert.True(users.GetUserCanResetLayoutsGlobally())
+
+        StandIn.Reset()
+        StandIn.Load(StandIn.MakeTable("stub_errors", "Procedure,Message", {"p_sup_get_user_object_permissions", "denied"},
+                                       {"p_obj_user_get_systemobject_permissions", "x"}, {"p_obj_user_get_allowed_reports", "x"}, {"p_obj_user_get_facilities_by_object", "x"}))
+        Assert.False(users.VerifyUserPermissionsBySystemObjectID(5, Base.BaseBusinessObject.enuPermissionType.Delete))
+        Assert.False(users.VerifyUserPermissionsBySystemObjectID1(5, Base.BaseBusinessObject.enuSystemAction.Archive))
+        Assert.Null(users.GetAllSystemObjectPermissions())
+        Assert.Null(users.GetAllReportPermissions())
+        Assert.Null(users.GetUserFacilitiesBySystemObjectPermission(5, Base.BaseBusinessObject.enuSystemAction.Read))
+        Assert.False(users.GetUserCanResetLayoutsGlobally())
+    End Sub
+
+    <Fact>
+    Public Sub SET25_FavouriteReports_AddExistsDelete()
+        StandIn.Reset()
+        StandIn.Load(StandIn.MakeTable("p_obj_usermyreport_existid", "Found", {" 1 "}))
+        Dim mine As New SystemSettings.UserMyReport(Who, StandIn.Url)
+        mine.AddReport(12, SystemSettings.UserMyReport.enuReportType.User)
+        Assert.Equal({"12", "2"}, {StandIn.Sent("p_obj_usermyreport_add")("@ID"), StandIn.Sent("p_obj_usermyreport_add")("@ReportType")})
+        Assert.True(mine.ReportExists(12))
+        Assert.Equal("1", StandIn.Sent("p_obj_usermyreport_existid")("@ReportType"))
+        Dim before = StandIn.Procedures().Count
+        Assert.False(mine.ReportExists(0))
+        Assert.Equal(before, StandIn.Procedures().Count)
+        StandIn.Load(StandIn.MakeTable("p_obj_usermyreport_existid", "Found", {"0"}))
+        Assert.False(mine.ReportExists(13, SystemSettings.UserMyReport.enuReportType.User))
+        mine.Delete(12, SystemSettings.UserMyReport.enuReportType.User)
+        Assert.Equal({"12", "2"}, {StandIn.Sent("p_obj_usermyreport_deletebyid")("@id"), StandIn.Sent("p_obj_usermyreport_deletebyid")("@ReportType")})
+    End Sub
+
+    <Fact>
+    Public Sub SET26_UserReports_NameRunViewsAndPreview()
+        StandIn.Reset()
+        StandIn.Load(StandIn.MakeTable("p_obj_userreport_checkname", "Clashes", {1}))
+        LoadSets("p_obj_userreport_execute", 1)
+        LoadSets("p_obj_userreport_getmainviews", 1)
+        LoadSets("p_obj_userreport_getsecondaryviews", 1)
+        LoadSets("p_obj_userreport_getviewcolumns", 1)
+        Dim reports As New SystemSettings.UserReport(Who, StandIn.Url)
+        Assert.Equal(1, reports.CheckName("Stock list", 3))
+        Assert.Equal({"Stock list", "3"}, {StandIn.Sent("p_obj_userreport_checkname")("@Name"), StandIn.Sent("p_obj_userreport_checkname")("@ID")})
+        Assert.Equal(2, reports.ExecuteReport(7, Data(StandIn.MakeTable("Parameter", "Name,Value", {"From", "2026-01-01"}))).Tables(0).Rows.Count)
+        Assert.Contains("<Value>2026-01-01</Value>", StandIn.Sent("p_obj_userreport_execute")("@XML"))
+        reports.ExecuteReport(7, Nothing)
+        Assert.Equal({"@UserName", "@id"}, StandIn.Sent("p_obj_userreport_execute").Keys)
+        Assert.Equal(2, reports.GetMainViews(4).Tables(0).Rows.Count)
+        Assert.Equal("4", StandIn.Sent("p_obj_userreport_getmainviews")("@ModuleID"))
+        reports.GetSecondaryViews(2, 4)
+        Assert.Equal({"2", "4"}, {StandIn.Sent("p_obj_userreport_getsecondaryviews")("@MainViewID"), StandIn.Sent("p_obj_userreport_getsecondaryviews")("@ModuleID")})
+        Assert.Equal("row1", reports.GetViewColumns(2, 6).Tables(0).Rows(0)("Name"))
+        Assert.Equal("6", StandIn.Sent("p_obj_userreport_getviewcolumns")("@SecondaryViewID"))
+        Assert.Equal(0, reports.DeletePreview().Tables.Count)
+        Assert.Equal("tester", StandIn.Sent("p_obj_userreport_delete_preview")("@UserName"))
+    End Sub
 End Class
