@@ -165,14 +165,14 @@ Public Class SystemSettingsTests
         StandIn.Reset()
         StandIn.Load(StandIn.MakeTable("p_obj_itemcrossreference_import", "Status", {0}))
         Dim file = TempFile("<root><ItemCrossReference name=""EU""><region code=""UK""><sectionType sectionTypeName=""UB""><item size=""203x133""/></sectionType>" &
-                            "<sectionType sectionTypeName=""UC""/><sectionType sectionTypeName=""PFC""/></region></ItemCrossReference></root>")
+                            "<sectionType sectionTypeName=""UC""/></region><region code=""EU""><sectionType sectionTypeName=""PFC""/></region></ItemCrossReference></root>")
         Dim refs As New SystemSettings.ItemCrossReference(Who, StandIn.Url)
         refs.SectionTypesToBeImported = New List(Of String) From {"UB", "PFC"}
         refs.Import(file, 1, {"x", DBNull.Value, ""})
         Dim calls = StandIn.Commands()
         Assert.Equal(2, calls.Count)
         Dim sent = StandIn.Sent("p_obj_itemcrossreference_import")
-        Assert.Equal("<Import><root><ItemCrossReference name=""EU""><region code=""UK""><sectionType sectionTypeName=""PFC"" /></region></ItemCrossReference></root></Import>", sent("@XML"))
+        Assert.Equal("<Import><root><ItemCrossReference name=""EU""><region code=""EU""><sectionType sectionTypeName=""PFC"" /></region></ItemCrossReference></root></Import>", sent("@XML"))
         Assert.Equal({"x", "*"}, {sent("@p1"), sent("@p3")})
         Assert.False(sent.ContainsKey("@p2"))
         Assert.Contains("<item size=""203x133"" />", calls(0).SelectSingleNode("Parameter[@Name='@XML']/@Value").Value)

@@ -95,12 +95,11 @@ Namespace SystemSettings
 					' filter list is set.
 					If mSectionTypesToBeImported.Count = 0 OrElse mSectionTypesToBeImported.Count > 0 AndAlso _
 						mSectionTypesToBeImported.Contains(lobjNodeEntities(lintTotalItemsProcessed).Attributes("sectionTypeName").Value) Then
-						' The wrapper is cloned shallowly from the first child at each level, so
-						' the file must begin with the root element and its first region, with no
-						' other nodes before them.
+						' The wrapper is cloned shallowly from the root element and from the sectionType's
+						' own ItemCrossReference and region, so the file must begin with the root element.
 						Dim lobjRoot As XmlNode = lobjXmlDocumentCompleteFile.ChildNodes(0).CloneNode(False)
-						lobjRoot.AppendChild(lobjXmlDocumentCompleteFile.ChildNodes(0).ChildNodes(0).CloneNode(False))
-						lobjRoot.ChildNodes(0).AppendChild(lobjXmlDocumentCompleteFile.ChildNodes(0).ChildNodes(0).ChildNodes(0).CloneNode(False))
+						lobjRoot.AppendChild(lobjNodeEntities(lintTotalItemsProcessed).ParentNode.ParentNode.CloneNode(False))
+						lobjRoot.ChildNodes(0).AppendChild(lobjNodeEntities(lintTotalItemsProcessed).ParentNode.CloneNode(False))
 						' AppendChild moves the sectionType node out of the loaded document into
 						' this chunk. Each chunk therefore holds exactly one sectionType inside
 						' copies of the root and region elements.
