@@ -107,7 +107,7 @@ Public Class SystemSettingsTests
             IO.File.Delete(file)
         Next
 
-        ' Representative details: the Notes marker and @Notes of User, the Script of an interface, batch XML of Import.
+        ' Representative details: User's @Notes, an interface's @Script, the batch XML of Import.
         StandIn.Reset()
         Dim user As New SystemSettings.User(Who, StandIn.Url)
         user.Insert(Data(StandIn.MakeTable("User", "Name,Notes", {"jo", "new"}), StandIn.MakeTable("User_Meta", "Field", {"x"})))
