@@ -10,6 +10,7 @@ Public Class ProductionTests
     ''' <summary>Loads the given tables as the replies of a procedure: p_x, p_x_2, p_x_3 ...</summary>
     Private Shared Sub Answer(procedure As String, ParamArray tables() As DataTable)
         For i = 0 To tables.Length - 1
+            If tables(i).DataSet IsNot Nothing Then tables(i).DataSet.Tables.Remove(tables(i))
             tables(i).TableName = procedure & If(i = 0, "", "_" & (i + 1))
         Next
         StandIn.Load(tables)
@@ -216,4 +217,194 @@ Public Class ProductionTests
         Assert.Equal(40, cutting.GetUserFields().Tables(0).Rows.Count)
         Assert.Equal("InventoryTransfer", StandIn.Sent("p_obj_userfield_get")("@SystemObjectName"))
     End Sub
+    ''' <summary>Console rows as GetProcesses names them: the second has no quantity ID and no cutting plan.</summary>
+    Private Shared Function ConsoleRows(table As String) As DataSet
+        Return Data(table, "ProductionWorkOrderProcessQuantityID,ProductionWorkOrderProcessID,ItemLocationID,ProductionWorkstationID,MarkID,LotID,ProcessType,CuttingPlanID,TransactionID,ContractBundleID,QuantityAtProcess,WIPBatch,LinkID,Extra",
+                    {1, 10, 20, 30, 40, 50, 1, 60, "T1", DBNull.Value, 2, "W1", 60, "x"},
+                    {DBNull.Value, 11, 20, 30, 41, 50, 1, DBNull.Value, "T2", 7, 3, "W2", DBNull.Value, "y"})
+    End Function
+
+    Private Shared Function Employees() As DataSet
+        Return Data("Employee", "LookupID,Name", {1, "Ann"}, {2, "Bob"})
+    End Function
+
+    ''' <summary>What a move procedure answers: one allocation and three item instances (the third at WIP status 2).</summary>
+    Private Shared Sub AnswerMoveData(procedure As String)
+        Answer(procedure, StandIn.MakeTable("t", "NestingResultAllocationID,OffcutLength,OffcutWidth,OffcutArea,OffcutDXF", {100, 1200.0, 50.0, 6.0, "d.dxf"}),
+               StandIn.MakeTable("t", "NestingResultAllocationID,ProductionWorkOrderProcessQuantityID,ProductionWorkOrderProcessID,ItemLocationID,ProductionWorkstationID,MarkID,LotID,ProcessType,CuttingPlanID,TransactionID,ContractBundleID,QuantityAtProcess,WIPStatus,Complete",
+                                 {100, 1, 10, 20, 30, 40, 50, 1, 60, "T1", DBNull.Value, 2, 1, True},
+                                 {100, DBNull.Value, 11, 20, 30, 41, 50, 1, DBNull.Value, "T2", 7, 3, 1, True},
+                                 {100, DBNull.Value, 11, 20, 30, 41, 50, 1, DBNull.Value, "T2", 7, 3, 2, True}))
+    End Sub
+
+    Private Shared Function Count(text As String, part As String) As Integer
+        Return System.Text.RegularExpressions.Regex.Matches(text, System.Text.RegularExpressions.Regex.Escape(part)).Count
+    End Function
+
+    <Fact>
+    Public Sub Prod06_Console_GetActOnMoveAndExchangeBars()
+        Dim console As New Production.ProductionConsole("tester", StandIn.Url)
+        StandIn.Reset()
+        Answer("p_obj_production_console_getprocesses", ConsoleRows("t").Tables(0), StandIn.MakeTable("t", "Total", {5}))
+        Dim processes = console.GetProcesses(1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, True, True, Employees(), 2, 12)
+        Assert.Equal({"ProductionConsoleProcess", "Totals"}, Names(processes))
+        Dim sent = StandIn.Sent("p_obj_production_console_getprocesses")
+        Assert.Equal({"1", "2", "11", "12", "1"}, {"@ProcessView", "@WorkOrderTypeID", "@ProductionWorkStationID", "@LocationFacilityID", "@ReturnTotals"}.Select(Function(k) sent(k)))
+        Assert.Contains("<LookupID>2</LookupID>", sent("@Employees"))
+        Assert.DoesNotContain("<LookupID>1</LookupID>", sent("@Employees"))
+
+        console.StartProcesses(processes, Employees(), 1, False, 2, New DateTime(2026, 12, 15, 9, 0, 0))
+        sent = StandIn.Sent("p_obj_production_console_action_processes")
+        Assert.Equal({"1", "2026-12-15T09:00:00"}, {sent("@ModificationType"), sent("@ActionTimeStamp")})
+        Assert.Contains("<Name>Ann</Name>", sent("@Employees"))
+        console.CancelProcesses(processes, Employees(), 0)
+        sent = StandIn.Sent("p_obj_production_console_action_processes")
+        Assert.Equal("2", sent("@ModificationType"))
+        Assert.DoesNotContain("LookupID", sent("@Employees"))
+        Assert.Contains("<Extra>x</Extra>", sent("@xml"))
+
+        Assert.Equal("BatchTotals", console.GetBatchTotals(processes, Employees(), 0, 3).Tables(0).TableName)
+        Answer("p_obj_production_console_get_inventory_items", StandIn.MakeTable("t", "ItemInventoryID", {1}))
+        Dim plans = Data("Plan", "cuttingPlanID,Bar", {60, 1}, {60, 2}, {61, 3})
+        Assert.Equal("ProductionConsoleExchangeBarSelect", console.GetItemInventoryList(plans).Tables(0).TableName)
+        sent = StandIn.Sent("p_obj_production_console_get_inventory_items")
+        Assert.Equal({1, 1, 0}, {Count(sent("@xml"), ">60<"), Count(sent("@xml"), ">61<"), Count(sent("@xml"), "Bar")})
+
+        console.MoveProcesses(processes, ContractID:=3, MovedOn:="Bay 2")
+        sent = StandIn.Sent("p_obj_production_console_move_processes")
+        Assert.Equal({"3", "-1", "0", "Bay 2"}, {"@ContractID", "@MoveToQuantity", "@EmployeeID", "@MovedOn"}.Select(Function(k) sent(k)))
+        Assert.False(sent.ContainsKey("@LocationFacilityID"))
+        Assert.DoesNotContain("<Extra>", sent("@xml"))
+        Assert.True(processes.Tables(0).Columns.Contains("Extra"))
+
+        console.StopProcesses(processes, 2, 3, 4, 5, 6, 7, 8, 9, 10, True, 1, "", False, Employees(), 2)
+        sent = StandIn.Sent("p_obj_production_console_action_processes")
+        Assert.Equal("3", sent("@ModificationType"))
+        Assert.False(sent.ContainsKey("@MovedOn"))
+        Assert.DoesNotContain("Bob", sent("@Employees"))
+        Assert.Contains("<LookupID>2</LookupID>", sent("@Employees"))
+        Assert.False(processes.Tables(0).Columns.Contains("Extra"))
+
+        AnswerMoveData("p_obj_production_console_getprocesses_tomove")
+        Dim moves = console.GetProcessesToMoveWithOffcuts(ConsoleRows("ProductionConsoleProcess"), Employees(), 0, True)
+        Assert.Contains("<ProductionMoveProcess>", StandIn.Sent("p_obj_production_console_getprocesses_tomove")("@xml"))
+        Dim listing = moves.Tables("NestingResultItemListing")
+        Assert.Equal({"W1", "W2", "W2"}, listing.Rows.Cast(Of DataRow).Select(Function(r) r("WIPBatch").ToString()))
+        Assert.Equal({True, True, False}, listing.Rows.Cast(Of DataRow).Select(Function(r) CBool(r("Complete"))))
+        Assert.Equal(3, moves.Tables("NestingResultAllocation").Rows(0).GetChildRows("ItemSource").Length)
+
+        console.StopProcessesWithOffcuts(moves, 2, 3, 4, 5, 6, 7, 8, 9, 10, "Bay 3", Employees(), 0, 4)
+        sent = StandIn.Sent("p_obj_production_console_action_processes")
+        Assert.Equal({"3", "1", "4", "Bay 3"}, {"@ModificationType", "@DisplayInstances", "@LocationFacilityID", "@MovedOn"}.Select(Function(k) sent(k)))
+        Assert.Equal(3, Count(sent("@xml"), "<OffcutLength>1200</OffcutLength>"))
+        Assert.Contains("<Complete>false</Complete>", sent("@xml"))
+        Assert.DoesNotContain("NestingResultAllocation>", sent("@xml"))
+        console.MoveProcessesWithOffcuts(moves, pintEmployeeID:=5)
+        sent = StandIn.Sent("p_obj_production_console_move_processes")
+        Assert.Equal(2, Count(sent("@xml"), "<ProductionConsoleProcess>"))
+        Assert.Equal("5", sent("@EmployeeID"))
+        Assert.Equal(3, moves.Tables("NestingResultItemListing").Rows.Count)
+
+        Answer("p_obj_production_console_getbars_tocut",
+               StandIn.MakeTable("t", "NestingResultAllocationID,ItemInventoryTrackingGuidID,ActualItemInventoryTrackingGuidID,ActualCastReference,SwapBarLocations,Length", {100, 5, 6, "C1", True, 6000.0}),
+               StandIn.MakeTable("t", "ItemInventoryTrackingGuidID", {8}))
+        Dim bars = console.GetBarsToBeCut(ConsoleRows("ProductionConsoleProcess"))
+        Assert.Equal({"BarsToCut", "AlternateBars"}, Names(bars))
+        Assert.Contains("<ProductionMoveProcess>", StandIn.Sent("p_obj_production_console_getbars_tocut")("@XML"))
+        console.UpdateBarsToCut(bars)
+        sent = StandIn.Sent("p_obj_production_console_updatebars_tocut")
+        Assert.Equal({1, 1, 0, 0}, {Count(sent("@XML"), "<ActualCastReference>C1<"), Count(sent("@XML"), "<ActualItemInventoryTrackingGuidID>6<"), Count(sent("@XML"), "Length"), Count(sent("@XML"), ">8<")})
+        console.ExchangeBarsToCut(bars)
+        Dim exchanged = StandIn.Sent("p_obj_production_console_exchangebars_tocut")("@XML")
+        Assert.Contains("<SwapBarLocations>true</SwapBarLocations>", exchanged)
+        Assert.DoesNotContain("Length", exchanged)
+        Answer("p_obj_production_console_offcuts_tocut", StandIn.MakeTable("t", "ItemInventoryID", {9}))
+        Assert.Equal("Inventory", console.GetOffcuts(bars).Tables(0).TableName)
+        Assert.DoesNotContain("Tracking", StandIn.Sent("p_obj_production_console_offcuts_tocut")("@XML"))
+        Assert.True(bars.Tables.Contains("AlternateBars"))
+    End Sub
+
+    <Fact>
+    Public Sub Prod07_Control_ProcessesMovesCamAndTaskInstances()
+        Dim control As New Production.ProductionControl("tester", StandIn.Url)
+        RoundTrip(control, "productioncontrol", "G", "ProductionControl", "")
+        StandIn.Load(StandIn.MakeTable("productioncontrolmovehistory", "productioncontrolmovehistoryID,Name", {1, "Moved"}, {2, "Back"}))
+        Assert.Equal(1, control.SearchProductionProcessMoveHistory({10, DBNull.Value, "Ba*"}).Tables(0).Rows.Count)
+        Assert.Equal("p_obj_production_control_move_history_search", StandIn.Procedures().Last())
+
+        Answer("p_obj_production_control_getprocesses", Tables(3))
+        Assert.Equal({"ProductionControlProcess", "ProductionControlStages", "ProcessTotals"}, Names(control.GetProcesses(2, ContractID:=5, DiplayClosedWorkOrders:=True)))
+        Dim sent = StandIn.Sent("p_obj_production_control_getprocesses")
+        Assert.Equal({"2", "5", "-1", "1"}, {"@FilterBy", "@ContractID", "@LotID", "@Status"}.Select(Function(k) sent(k)))
+        Answer("p_obj_production_control_getprocesses1", Tables(3))
+        Assert.Equal("ProcessTotals", control.GetProcesses1(ContractBatchID:=4, DisplayInstances:=True).Tables(2).TableName)
+        sent = StandIn.Sent("p_obj_production_control_getprocesses1")
+        Assert.Equal({"4", "1", "1000", "-1"}, {"@ContractBatchID", "@DisplayInstances", "@MaximumRows", "@LocationFacility"}.Select(Function(k) sent(k)))
+
+        Dim selection = Data("ProductionControlProcess", "ProductionWorkOrderProcessID", {10}, {11})
+        Answer("p_obj_production_control_getprocesses_tomove", Tables(6))
+        Assert.Equal({"ProductionControlProcess", "ItemLocation", "ItemInventoryTransaction", "ProductionWorkStation", "ProductionWorkOrderProcesses", "ProductionProcessSequence"},
+                     Names(control.GetProcessesToMove(selection, False)))
+        Assert.Equal("0", StandIn.Sent("p_obj_production_control_getprocesses_tomove")("@MoveForwards"))
+        Answer("p_obj_production_control_processes_move", Tables(2))
+        Assert.Equal(2, control.ProcessesMove(selection).Tables.Count)
+        Assert.False(StandIn.Sent("p_obj_production_control_processes_move").ContainsKey("@MovedOn"))
+        Answer("p_obj_production_control_processes_move", Tables(3))
+        Assert.Equal({"Transaction", "ShippingDocuments", "RecieveFromWorkOrder"}, Names(control.ProcessesMove(selection, blnComplete:=True, EmployeeID:=7, MovedOn:="Bay 1")))
+        sent = StandIn.Sent("p_obj_production_control_processes_move")
+        Assert.Equal({"1", "1", "7", "Bay 1", "0", "1"}, {"@MoveForwards", "@Complete", "@EmployeeID", "@MovedOn", "@DeleteHistory", "@CompleteDocuments"}.Select(Function(k) sent(k)))
+        Answer("p_obj_production_control_processes_move_get_processes", Tables(1))
+        Assert.Equal("Table", control.GetProcessesToMoveProcesses(10, False).Tables(0).TableName)
+        Assert.Equal("0", StandIn.Sent("p_obj_production_control_processes_move_get_processes")("@MoveForwards"))
+
+        Answer("p_obj_production_control_processes_send_cam_details", StandIn.MakeTable("t", "OutputID,Name", {1, "Saw"}, {2, "Drill"}),
+               StandIn.MakeTable("t", "OutputID,Name", {1, "Saw 2"}, {1, "Saw 3"}), StandIn.MakeTable("t", "Setting", {"x"}))
+        Dim cam = control.ProductionControlProcessSendCAMDetails(selection)
+        Assert.Equal({"Workstations", "AlternateWorkstations", "FenicePlusSettings"}, Names(cam))
+        Assert.Equal(2, cam.Tables("Workstations").Rows.Find(1).GetChildRows("AlternateWorkstations").Length)
+        Assert.Equal({1, 2}, {CInt(cam.Tables(0).Rows(0)("TableType")), CInt(cam.Tables(1).Rows(0)("TableType"))})
+        Assert.True(StandIn.Sent("p_obj_production_control_processes_send_cam_details").ContainsKey("@ClientPath"))
+        control.ClearSessionCAM("S-1")
+        Assert.Equal("S-1", StandIn.Sent("p_obj_production_control_processes_cleare_session_cam")("@SessionGUID"))
+        Answer("p_obj_production_control_processes_get_nested_bar_data", Tables(2))
+        Assert.Equal({"InventoryItem", "MarkItem"}, Names(control.ProductionControlGetDSTVPlusData(selection)))
+        Answer("p_obj_ContractItemCAM_getXML", Tables(1))
+        Assert.Single(control.GetCAMXML(selection).Tables)
+        Answer("p_obj_production_control_getdxf", Tables(1))
+        Assert.Single(control.GetDXF(selection).Tables)
+        Assert.Contains("<ProductionWorkOrderProcessID>11<", StandIn.Sent("p_obj_production_control_getdxf")("@XML"))
+        Answer("p_obj_production_get_workloaded_data", Tables(3))
+        Assert.Equal({"Stages", "Processes", "Workstations"}, Names(control.GetProductionWorkLoadedData(ContractBatchID:=3)))
+        Assert.Equal("3", StandIn.Sent("p_obj_production_get_workloaded_data")("@ContractBatchID"))
+        control.ProductionControlBatchUpdate(selection, 5, 6, 2)
+        sent = StandIn.Sent("p_obj_production_control_batch_update")
+        Assert.Equal({"5", "6", "2"}, {"@ProductionProcessID", "@AfterProductionProcessID", "@BatchOption"}.Select(Function(k) sent(k)))
+
+        Dim offcutInput = ConsoleRows("ProductionControlProcess")
+        offcutInput.Tables(0).Columns.Remove("CuttingPlanID")
+        AnswerMoveData("p_obj_production_control_getprocesses_tomove_with_offcuts")
+        Dim moves = control.GetProcessesToMoveWithOffcuts(offcutInput)
+        sent = StandIn.Sent("p_obj_production_control_getprocesses_tomove_with_offcuts")
+        Assert.Equal({1, 2, 0, 0}, {Count(sent("@xml"), "<CuttingPlanID>60</CuttingPlanID>"), Count(sent("@xml"), "<ProductionMoveProcess>"), Count(sent("@xml"), "LinkID"), Count(sent("@xml"), "WIPBatch")})
+        Assert.True(offcutInput.Tables(0).Columns.Contains("LinkID"))
+        Assert.Equal(3, moves.Tables("NestingResultAllocation").Rows(0).GetChildRows("ItemSource").Length)
+        moves.Tables("NestingResultItemListing").Rows(2)("Complete") = False
+        moves.AcceptChanges()
+        control.MoveProcessesWithOffcuts(moves, ContractID:=5, pintEmployeeID:=7)
+        sent = StandIn.Sent("p_obj_production_control_move_processes_with_offcuts")
+        Assert.Equal({2, 2, 0}, {Count(sent("@xml"), "<ProductionControlProcess>"), Count(sent("@xml"), "<OffcutDXF>d.dxf</OffcutDXF>"), Count(sent("@xml"), "Complete")})
+        Assert.Equal({"5", "7"}, {sent("@ContractID"), sent("@EmployeeID")})
+
+        Dim instances = Tables(23)
+        instances(0) = StandIn.MakeTable("t", "ProductionRequiredTaskInstanceID,Complete", {1, True}, {2, False})
+        Answer("p_obj_production_control_get_tracked_taskinstances", instances)
+        Dim tracked = control.GetTrackedRequiredTaskInstances(selection, 2)
+        Assert.Equal({"ProductionWorkOrderProcessQuantityRequiredTaskInstance", "Employee"}, {tracked.Tables(0).TableName, tracked.Tables(22).TableName})
+        Assert.Equal("2", StandIn.Sent("p_obj_production_control_get_tracked_taskinstances")("@LaunchMode"))
+        Assert.True(control.CheckForOutstandingTaskInstances(selection, 2))
+        Assert.Equal("1", StandIn.Sent("p_obj_production_control_get_tracked_taskinstances")("@InstancesOnly"))
+        control.UpdateTrackedRequiredTaskInstances(tracked)
+        Assert.Contains("<Complete>false</Complete>", StandIn.Sent("p_obj_production_control_update_tracked_taskinstances")("@XML"))
+    End Sub
+
 End Class
