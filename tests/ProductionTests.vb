@@ -407,4 +407,90 @@ Public Class ProductionTests
         Assert.Contains("<Complete>false</Complete>", StandIn.Sent("p_obj_production_control_update_tracked_taskinstances")("@XML"))
     End Sub
 
+    <Fact>
+    Public Sub Prod08_Containers_CrudAddAndRemoveContents()
+        Dim containers As New Production.ProductionContainer("tester", StandIn.Url)
+        RoundTrip(containers, "productioncontainer", "ISUDX", "", "ProductionContainer")
+        Answer("p_obj_productioncontainer_getbyid", StandIn.MakeTable("t", "ProductionContainerID", {1}), StandIn.MakeTable("t", "F", {1}),
+               StandIn.MakeTable("t", "ProductionContainerItemID", {10}, {11}), StandIn.MakeTable("t", "F", {1}),
+               StandIn.MakeTable("t", "ProductionContainerItemID,ProductionProposedMovementItemID", {10, 20}, {10, 21}),
+               StandIn.MakeTable("t", "ProductionProposedMovementItemID,Qty", {20, 1}, {20, 2}, {99, 3}))
+        Dim got = containers.GetByID(1)
+        Assert.Equal({"ProductionContainer", "ProductionContainer_Meta", "ProductionContainerItem", "ProductionContainerItem_Meta", "MovementPackageItem", "ProductionPackageItem"}, Names(got))
+        Dim movementItems = got.Tables("ProductionContainerItem").Rows(0).GetChildRows("MovementPackage")
+        Assert.Equal(2, movementItems.Length)
+        Assert.Equal(2, movementItems(0).GetChildRows("ProductionPackage").Length)
+
+        Dim orders = Data("WorkOrder", "ProductionWorkOrderID", {1}, {2})
+        Answer("p_obj_productioncontainer_getprocesses_toadd", Tables(4))
+        containers.DisplayInstance = True
+        Assert.Equal({"ProductionContainerItem", "ProductionContainers", "ProductionWorkOrderProcesses", "ProductionWorkOrderProcessesOnContainers"}, Names(containers.GetProcessesToAdd(orders)))
+        Assert.Equal("1", StandIn.Sent("p_obj_productioncontainer_getprocesses_toadd")("@DisplayInstances"))
+        Answer("p_obj_productioncontainer_getpackages_toadd", Tables(3))
+        Assert.Equal({"ProductionContainerPackage", "ProductionContainers", "InvalidPackageContainers"}, Names(containers.GetPackagesToAdd(orders)))
+        Answer("p_obj_productioncontainer_getmovements_toadd", Tables(3))
+        Assert.Equal({"ProductionContainerMovement", "ProductionContainers", "InvalidMovementContainers"}, Names(containers.GetMovementsToAdd(orders)))
+        Answer("p_obj_productioncontainer_items_get", Tables(1))
+        Assert.Equal("ProductionContainerItem", containers.GetContainerItems(orders, False).Tables(0).TableName)
+        Assert.Equal("0", StandIn.Sent("p_obj_productioncontainer_items_get")("@DisplayInstances"))
+        containers.AddContainerItems(orders)
+        containers.AddContainerPackages(orders)
+        containers.AddContainerMovements(orders)
+        containers.DeleteContainerItems(orders)
+        Assert.Equal({"p_obj_productioncontainer_items_add", "p_obj_productioncontainer_packages_add", "p_obj_productioncontainer_movements_add", "p_obj_productioncontainer_delete_items"},
+                     StandIn.Procedures().Skip(StandIn.Procedures().Count - 4))
+        Assert.Equal(2, Count(StandIn.Sent("p_obj_productioncontainer_delete_items")("@xml"), "<ProductionWorkOrderID>"))
+    End Sub
+
+    <Fact>
+    Public Sub Prod09_Packages_CrudAddAndRemoveItems()
+        Dim packages As New Production.ProductionPackage("tester", StandIn.Url)
+        RoundTrip(packages, "productionpackage", "ISGUDX", "ProductionPackage", "ProductionPackage")
+        Dim orders = Data("WorkOrder", "ProductionWorkOrderID", {1}, {2})
+        Answer("p_obj_productionpackage_getprocesses_toadd", Tables(4))
+        Assert.Equal({"ProductionPackageItem", "ProductionPackages", "ProductionWorkOrderProcesses", "ProductionWorkOrderProcessesOnPackages"}, Names(packages.GetProcessesToAdd(orders)))
+        Assert.False(StandIn.Sent("p_obj_productionpackage_getprocesses_toadd").ContainsKey("@DisplayInstances"))
+        Answer("p_obj_productionpackage_items_get", Tables(1))
+        Assert.Equal("ProductionPackageItem", packages.GetPackageItems(orders, True).Tables(0).TableName)
+        Assert.Equal("1", StandIn.Sent("p_obj_productionpackage_items_get")("@DisplayInstances"))
+        packages.AddPackageItems(orders)
+        Assert.Contains("<ProductionWorkOrderID>2<", StandIn.Sent("p_obj_productionpackage_items_add")("@xml"))
+        packages.DeletePackageItems(orders, True)
+        Assert.Equal("1", StandIn.Sent("p_obj_productionpackage_delete_items")("@Remove"))
+    End Sub
+
+    <Fact>
+    Public Sub Prod10_ProposedMovements_CrudItemsPackagesAndReports()
+        Dim movements As New Production.ProductionProposedMovement("tester", StandIn.Url)
+        RoundTrip(movements, "productionproposedmovement", "ISUDX", "", "ProductionProposedMovement")
+        Answer("p_obj_production_proposed_movement_getbyid", StandIn.MakeTable("t", "ProductionProposedMovementID", {1}), StandIn.MakeTable("t", "F", {1}),
+               StandIn.MakeTable("t", "ProductionProposedMovementItemID", {20}, {21}), StandIn.MakeTable("t", "F", {1}),
+               StandIn.MakeTable("t", "ProductionProposedMovementItemID,Qty", {21, 1}, {21, 2}))
+        Dim got = movements.GetByID(1)
+        Assert.Equal("ProductionPackageItem", got.Tables(4).TableName)
+        Assert.Equal(2, got.Tables("ProductionProposedMovementItem").Rows(1).GetChildRows("ProductionPackage").Length)
+
+        Dim items = Data("Item", "ProductionProposedMovementItemID", {20}, {21})
+        Answer("p_obj_production_proposed_movement_items_get", Tables(1))
+        Assert.Equal("ProductionProposedMovementItem", movements.GetMovementItems(items, True).Tables(0).TableName)
+        Answer("p_obj_production_proposed_movement_getprocesses_toadd", Tables(4))
+        Assert.Equal({"ProductionProposedMovementItem", "ProductionProposedMovementDocuments", "ProductionWorkOrderProcesses", "ProductionWorkOrderProcessesOnDocuments"}, Names(movements.GetProcessesToAdd(items)))
+        Answer("p_obj_production_proposed_movement_getpackages_toadd", Tables(3))
+        Assert.Equal({"ProductionProposedMovementPackage", "ProductionProposedMovementDocuments", "InvalidPackageDocuments"}, Names(movements.GetPackagesToAdd(items)))
+        movements.AddMovementItems(items)
+        movements.AddMovementPackages(items)
+        movements.BatchUpdate(items)
+        movements.DeleteMovementItems(items)
+        Assert.False(StandIn.Sent("p_obj_production_proposed_movement_delete_items").ContainsKey("@Remove"))
+        movements.DeleteMovementItems(items, False)
+        Assert.Equal("0", StandIn.Sent("p_obj_production_proposed_movement_delete_items")("@Remove"))
+        Assert.Equal({"p_obj_production_proposed_movement_items_add", "p_obj_production_proposed_movement_packages_add", "p_obj_Production_Proposed_Movement_BatchUpdate"},
+                     StandIn.Procedures().Skip(StandIn.Procedures().Count - 5).Take(3))
+        Answer("p_obj_production_proposed_movement_get_reports_by_id", Tables(1))
+        Answer("p_obj_production_proposed_movement_get_reports_by_pwocid", Tables(1))
+        Assert.Equal("ProposedMovementReport", movements.GetReportsByID(1).Tables(0).TableName)
+        Assert.Equal("ProposedMovementReport", movements.GetReportsByProductionWorkOrderContractID(5).Tables(0).TableName)
+        Assert.Equal("5", StandIn.Sent("p_obj_production_proposed_movement_get_reports_by_pwocid")("@ProductionWorkOrderContractID"))
+    End Sub
+
 End Class
