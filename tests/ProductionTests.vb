@@ -60,17 +60,6 @@ Public Class ProductionTests
     End Sub
 
     ''' <summary>
-    ''' The stand-in reads @XML for every *_update/*_delete procedure, so one called without it fails
-    ''' there after the call is recorded. Only that failure is let pass.
-    ''' </summary>
-    Private Shared Sub WithoutXml(action As Action)
-        Try
-            action()
-        Catch ex As Exception When ex.Message.Contains("'@XML'")
-        End Try
-    End Sub
-
-    ''' <summary>
     ''' Runs the plain CRUD a class configures against a held table named after its procedures
     ''' (entity), rows 1 Alpha and 2 Beta. ops: I insert, S search, G get by ID, U update, D delete
     ''' by ID, X delete by DataSet, M import, E export. A wrong procedure name or alias fails here.
@@ -191,7 +180,7 @@ Public Class ProductionTests
         assembly.AddMarkToAssemble(20, 1, 2, 5, 6, "Y1", DBNull.Value, 3, 4, 9)
         Was("p_obj_production_assembly_mark_add", "@id=20", "@markid=1", "@Quantity=2", "@Sourcelocationid=5", "@ItemLocationID=6", "@YardReference=Y1",
             "@ItemClassificationID=3", "@ContractMarkPhaseLotID=4", "@CostCodeID=9", "!@TrackingNumber")
-        WithoutXml(Sub() assembly.DeleteMarkToAssemble(7, 70))
+        assembly.DeleteMarkToAssemble(7, 70)
         Was("p_obj_production_assembly_mark_delete", "@id=7", "@ItemInventoryTrackingGuidID=70")
         UserFieldsAsInventoryTransfer(assembly)
         Assert.Equal("ItemInventoryProduction", assembly.GetByID(3).Tables(0).TableName)
@@ -226,7 +215,7 @@ Public Class ProductionTests
         Was(P & "completed_contract_inventory", "@DisplayInstances=1")
         cutting.GetCuttingPlanInventory(20, Data("Allocation", "CuttingPlanID", {3}))
         Was(P & "cuttingplan_add", "@TransactionID=20", "@XML~<CuttingPlanID>3</CuttingPlanID>")
-        WithoutXml(Sub() cutting.Deleteline(21))
+        cutting.Deleteline(21)
         Was(P & "line_delete", "@id=21")
         cutting.AddCutline(22, 1)
         cutting.AddMarkline(23, 24, 1.5)
@@ -526,7 +515,7 @@ Public Class ProductionTests
                      System.Text.RegularExpressions.Regex.Replace(StandIn.Sent(P & "contract_deleteby_PWOC")("@ProductionWorkOrderContract"), "\s", ""))
         issue.UnIssue_By_PWOC(31, True)
         Was(P & "contract_deletebyid", "@WorkOrderContractID=31", "@DeleteWorkOrder=1")
-        WithoutXml(Sub() issue.RemoveTempWizardRecords("G-1"))
+        issue.RemoveTempWizardRecords("G-1")
         Was("p_obj_productionworkorder_template_delete", "@SessionGUID=G-1")
 
         Const Wrapper = "p_obj_productionworkorder_template_create_wrapper"
@@ -638,7 +627,7 @@ Public Class ProductionTests
         Answer(P & "workorderpriority", Tables(1))
         Assert.Equal("WorkOrders", planning.GetWorkOrdersPriority(planned, New Date(2026, 12, 1), New Date(2026, 12, 31)).Tables(0).TableName)
         Was(P & "workorderpriority", "@StartDate=2026-12-01T00:00:00", "@PlanningDetail~<LotID>4<")
-        WithoutXml(Sub() planning.SaveWorkOrdersPriority(planned, New Date(2026, 12, 2)))
+        planning.SaveWorkOrdersPriority(planned, New Date(2026, 12, 2))
         Was(P & "workorderpriority_update", "@PriorityData~<LotID>4<")
 
         Answer(P & "get_plans", PlanningTables())
@@ -757,7 +746,7 @@ Public Class ProductionTests
         Assert.True(tasks.VerifyUserPermissions1(Base.BaseBusinessObject.enuSystemAction.Update))
         Was("p_sup_get_user_object_permissions", "@object=RequiredTask", "@action=Update")
         Assert.Equal("ProductionRequiredTask", tasks.GetByID(2).Tables(0).TableName)
-        WithoutXml(Sub() tasks.DeleteUserRestrictionData(4))
+        tasks.DeleteUserRestrictionData(4)
         Was("p_obj_userrestriction_data_delete", "@SystemObjectName=RequiredTask", "@ID=4")
 
         Dim extractor As New Production.ProductionRequiredTaskExtractor("tester", StandIn.Url)

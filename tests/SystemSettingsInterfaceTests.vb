@@ -25,14 +25,6 @@ Public Class SystemSettingsInterfaceTests
         Next
     End Sub
 
-    ''' <summary>Runs a call whose reply the stand-in can't give (see the test); its record is what is read.</summary>
-    Private Shared Sub Attempt(action As Action)
-        Try
-            action()
-        Catch ex As Exception
-        End Try
-    End Sub
-
     ''' <summary>What a caller hands the script object as its progress display (late bound).</summary>
     Public Class ProgressShown
         Public Shown As Boolean
@@ -217,16 +209,14 @@ Public Class SystemSettingsInterfaceTests
 
     <Fact>
     Public Sub SET19_SaveTransactionImport_ReferenceIdElseName()
-        ' The stand-in reads every *_insert as an @XML insert, and this one sends @File: the call is
-        ' recorded, then refused. The parameters it carried are what this test reads.
         StandIn.Reset()
         Dim link As New SystemSettings.TransactionInterface(Who, StandIn.Url)
         Dim file = Data(StandIn.MakeTable("PurchaseOrder", "Reference", {"PO1001"}))
-        Attempt(Sub() link.SaveTransactionImport(file, 6, 0, "PO1001", 0, "po.csv"))
+        link.SaveTransactionImport(file, 6, 0, "PO1001", 0, "po.csv")
         Dim sent = StandIn.Sent("p_obj_transactionimport_insert")
         Assert.Equal({"@UserName", "@ImportTypeID", "@ReferenceName", "@FileName", "@File"}, sent.Keys)
         Assert.Contains("<Reference>PO1001</Reference>", sent("@File"))
-        Attempt(Sub() link.SaveTransactionImport(file, 6, 42, "PO1001", 9, "po.csv"))
+        link.SaveTransactionImport(file, 6, 42, "PO1001", 9, "po.csv")
         sent = StandIn.Sent("p_obj_transactionimport_insert")
         Assert.Equal({"42", "9"}, {sent("@ReferenceID"), sent("@ReferenceID2")})
         Assert.False(sent.ContainsKey("@ReferenceName"))
@@ -264,14 +254,13 @@ Public Class SystemSettingsInterfaceTests
         Assert.Null(report.GetTransactionsToExport())
         Assert.Equal(before, StandIn.Procedures().Count)
 
-        ' The log and the import save are *_insert calls without @XML, which the stand-in records and then refuses.
         Dim incoming As New SystemSettings.TransactionInterfaceScriptObject(Who, StandIn.Url, 3, 6, "C:\in", "po.csv", "ftp", "pw") With {.ReferenceName = "PO9"}
         incoming.SetDataset(Data(StandIn.MakeTable("PurchaseOrder", "Reference", {"PO9"})))
-        Attempt(Sub() incoming.SaveImportedDataset())
+        incoming.SaveImportedDataset()
         Dim sent = StandIn.Sent("p_obj_transactionimport_insert")
         Assert.Equal({"6", "PO9", "po.csv"}, {sent("@ImportTypeID"), sent("@ReferenceName"), sent("@FileName")})
         invoices.LogName = "Run 7"
-        Attempt(Sub() invoices.WriteToTransactionInterfaceLog(31, 2, "rejected"))
+        invoices.WriteToTransactionInterfaceLog(31, 2, "rejected")
         sent = StandIn.Sent("p_obj_TransactionInterfaceLog_insert")
         Assert.Equal({"31", "3", "2", "rejected", "Run 7"}, {sent("@TransactionID"), sent("@TransactionInterfaceID"), sent("@LogTypeID"), sent("@LogDetails"), sent("@Name")})
     End Sub
@@ -301,7 +290,7 @@ Public Class SystemSettingsInterfaceTests
         Assert.Equal({"1", "2026-01-05 08:00"}, {StandIn.Sent("p_obj_barcode_upload_move")("@IgnoreInvalidProcesses"), StandIn.Sent("p_obj_barcode_upload_move")("@MovedOn")})
         barcodes.BarcodeListingRevalidateMarks(2, "g-1", scans, 4)
         Assert.Equal("4", StandIn.Sent("p_obj_barcode_upload_revalidatemark")("@ProcessingOptions"))
-        Attempt(Sub() barcodes.RemoveTempWizardRecords("g-1")) ' a *_delete without @XML: recorded, then refused by the stand-in
+        barcodes.RemoveTempWizardRecords("g-1")
         Assert.Equal("g-1", StandIn.Sent("p_obj_barcode_upload_delete")("@SessionGUID"))
 
         Assert.Equal({"ReturnValue", "Processes", "ProposedMovements", "MarkItemDetails"}, Names(barcodes.RFBarcodingValidate("g-2", "M100", 5, "2026-01-05 08:00", 1)))

@@ -86,7 +86,7 @@ Public Class SystemSettingsTests
                 lastCall("delete")
                 If sameName Then Assert.Equal(0, obj.GetByID(2).Tables(0).Rows.Count)
             End If
-            ' ReportBatch and UserReport delete by ID through p_obj_<x>_delete, which the stand-in reads as an @XML delete.
+            ' ReportBatch and UserReport delete by ID through p_obj_<x>_delete, not the _deletebyid name this loop checks.
             If entity <> "UserReport" AndAlso entity <> "ReportBatch" AndAlso Runs(Sub() obj.Delete(1)) Then
                 lastCall("deletebyid")
                 Assert.Equal("1", StandIn.Sent(StandIn.Procedures().Last())("@id"))
