@@ -26,7 +26,7 @@ Namespace Item
             StoredProcSearch = "p_obj_itemlocationrule_search"
             StoredProcGetByID = "p_obj_itemlocationrule_getbyid"
             StoredProcExport = "p_obj_itemlocationrule_export"
-            StoredProcImport = "p_obj_itemlocationnrule_import"
+            StoredProcImport = "p_obj_itemlocationrule_import"
             StoredProcDeleteByID = "p_obj_itemlocationrule_deletebyid"
         End Sub
 
