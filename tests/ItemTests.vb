@@ -20,9 +20,9 @@ Partial Public Class ItemTests
     ''' <summary>
     ''' Record calls as a caller makes them: Insert of two rows, Search (when searchProc is given), GetByID
     ''' answered with one table per alias, Update, Delete and Delete by ID (when byId); asserts the
-    ''' procedures reached and returns the GetByID result.
+    ''' procedures reached and returns the names of the GetByID tables.
     ''' </summary>
-    Private Shared Function RunCrud(target As Base.BaseBusinessObject, prefix As String, tables As Integer, Optional searchProc As String = "", Optional insertProc As String = "", Optional byId As Boolean = True) As DataSet
+    Private Shared Function RunCrud(target As Base.BaseBusinessObject, prefix As String, tables As Integer, Optional searchProc As String = "", Optional insertProc As String = "", Optional byId As Boolean = True) As String
         If searchProc = "" Then searchProc = prefix & "_search"
         If insertProc = "" Then insertProc = prefix & "_insert"
         If searchProc <> "-" Then StandIn.Load(StandIn.MakeTable(searchProc, "ID,Name", {1, "Alpha"}, {2, "Beta"}))
@@ -37,6 +37,7 @@ Partial Public Class ItemTests
             expected.Add(searchProc)
         End If
         Dim record = target.GetByID(2)
+        Dim tableNames = Names(record)
         Assert.Equal("2", StandIn.Sent(prefix & "_getbyid")("@id"))
         record.Tables(0).Rows(0)("Name") = "Gamma"
         target.Update(record)
@@ -49,7 +50,7 @@ Partial Public Class ItemTests
             expected.Add(prefix & "_deletebyid")
         End If
         Assert.Equal(Lower(expected), Lower(StandIn.Procedures()))
-        Return record
+        Return tableNames
     End Function
 
     Private Shared Function Names(data As DataSet) As String
