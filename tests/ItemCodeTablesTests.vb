@@ -58,7 +58,7 @@ Partial Public Class ItemTests
         Assert.Equal("ItemLocationInventory", found.DataSetName)
         Assert.Equal(2, found.Tables(0).Rows.Count)
         Dim sent = StandIn.Sent("p_obj_itemlocationrule_SectionsorItems_search")
-        Assert.Equal({"20", "4", "2", "3", "203x133"}, {sent("@rows"), sent("@id"), sent("@p1"), sent("@p2"), sent("@p3")})
+        Assert.Equal({"20", "4", "2", "3", "203x133"}, Values(sent, "@rows", "@id", "@p1", "@p2", "@p3"))
 
         StandIn.Reset()
         Dim machineRules As New Item.ItemLocationRuleVoortman("tester", StandIn.Url)
@@ -111,13 +111,13 @@ Partial Public Class ItemTests
         Assert.Equal(2, StandIn.Procedures().Where(Function(n) n = "p_obj_sectiontype_import").Count())
         Dim sent = StandIn.Sent("p_obj_sectiontype_import")
         Assert.Equal("<Import><SectionRegion R=""3"" /></Import>", sent("@XML"))
-        Assert.Equal({"x", "*"}, {sent("@p1"), sent("@p3")})
+        Assert.Equal({"x", "*"}, Values(sent, "@p1", "@p3"))
         Assert.False(sent.ContainsKey("@p2"))
         Assert.Contains(vbLf & "  <SectionType>", types.Export().Replace(vbCr, ""))
         Assert.Equal("I", types.GetExtended(3).Tables(0).Rows(0)("Shape"))
         types.BatchUpdate(Data(StandIn.MakeTable("SectionType", "SectionTypeID", {1}, {2})), 4, tintPriceUnitID:=6, tblnBackFlush:=True)
         sent = StandIn.Sent("p_obj_sectiontype_batchupdate")
-        Assert.Equal({"4", "0", "6", "1", "0", "0"}, {sent("@SectionRollTypeID"), sent("@WeightCalcTypeID"), sent("@PriceUnitID"), sent("@BackFlush"), sent("@ApplyToBackFlush"), sent("@ApplyDisplayFlatInNestWizard")})
+        Assert.Equal({"4", "0", "6", "1", "0", "0"}, Values(sent, "@SectionRollTypeID", "@WeightCalcTypeID", "@PriceUnitID", "@BackFlush", "@ApplyToBackFlush", "@ApplyDisplayFlatInNestWizard"))
         Assert.Equal(2, types.GetLinearWeightCalcWithEach().Tables(0).Rows.Count)
         Assert.Equal("LINEARWEIGHTCALCTYPEWITHEACH", StandIn.Sent("p_obj_lookup_search")("@name"))
         types.GetNonLinearWeightCalcWithEach()
@@ -163,7 +163,7 @@ Partial Public Class ItemTests
         Assert.Equal("7", StandIn.Sent("p_obj_sectionwizard_get_all_data")("@RegionID"))
         Assert.Equal(3, wizard.UpdateAllSectionData("<Updated/>", True, False).Tables(0).Rows(0)(0))
         Dim sent = StandIn.Sent("p_obj_sectionwizard_process")
-        Assert.Equal({"<Updated/>", "1", "0"}, {sent("@UpdatedData"), sent("@ApplyMaskToNewData"), sent("@RemoveEmptyParents")})
+        Assert.Equal({"<Updated/>", "1", "0"}, Values(sent, "@UpdatedData", "@ApplyMaskToNewData", "@RemoveEmptyParents"))
     End Sub
 
     Private Shared Function DataWith(wizard As Item.SectionWizard, count As Integer) As DataSet

@@ -48,7 +48,7 @@ Partial Public Class ItemTests
         Assert.Equal(session, StandIn.Sent("p_obj_essentials_itemsuppliers_updatelengths")("@SessionGUID"))
         ' The stand-in reads every *_update as an update of @XML rows, so this call fails there after being recorded.
         Assert.ThrowsAny(Of Exception)(Sub() suppliers.UpdateItemSuppliers(session))
-        Assert.Equal({"tester", session}, {StandIn.Sent("p_obj_essentials_itemsuppliers_update")("@username"), StandIn.Sent("p_obj_essentials_itemsuppliers_update")("@SessionGUID")})
+        Assert.Equal({"tester", session}, SentValues("p_obj_essentials_itemsuppliers_update", "@username", "@SessionGUID"))
         suppliers.CleanUpWorkArea(session)
         Assert.Equal(session, StandIn.Sent("p_obj_essentials_itemsuppliers_cleanup")("@SessionGUID"))
     End Sub
@@ -63,7 +63,7 @@ Partial Public Class ItemTests
         StandIn.Load(StandIn.MakeTable("p_obj_ItemReservation_Getcuts", "Length", {3000}, {2500}))
         Assert.Equal(2, production.GetItemCuts(5, 4).Tables(0).Rows.Count)
         Dim sent = StandIn.Sent("p_obj_ItemReservation_Getcuts")
-        Assert.Equal({"5", "4"}, {sent("@ItemReservationID"), sent("@ItemID")})
+        Assert.Equal({"5", "4"}, Values(sent, "@ItemReservationID", "@ItemID"))
         Assert.False(sent.ContainsKey("@username"))
     End Sub
 
@@ -81,7 +81,7 @@ Partial Public Class ItemTests
         Assert.Equal({"NestingObject", "Nesting,Nesting_Meta"}, {options.DataSetName, Names(options)})
         Assert.False(StandIn.Sent("p_obj_Nesting_getbyid").ContainsKey("@ProductionWorkStationID"))
         Assert.Equal("Nesting,Nesting_Meta", Names(nesting.GetByWorkstationID(3, 8, True)))
-        Assert.Equal({"8", "1"}, {StandIn.Sent("p_obj_Nesting_getbyid")("@ProductionWorkStationID"), StandIn.Sent("p_obj_Nesting_getbyid")("@CancelRecentlyUsed")})
+        Assert.Equal({"8", "1"}, SentValues("p_obj_Nesting_getbyid", "@ProductionWorkStationID", "@CancelRecentlyUsed"))
 
         nesting.ProductionWorkStationID = 8
         options.Tables(0).Rows(0)("SawBladeThick") = 5.0
@@ -96,10 +96,10 @@ Partial Public Class ItemTests
         Assert.Equal("3", StandIn.Sent("p_obj_contractnesting_deletebyid")("@id"))
         nesting.InsertItemNest(Data(StandIn.MakeTable("Nest", "BarNo,Length", {1, 6000}, {2, 12000})), 1, 20, 2, 4)
         Dim sent = StandIn.Sent("p_obj_nest_insert_result")
-        Assert.Equal({"1", "20", "2", "4"}, {sent("@SourceTypeID"), sent("@SourceKey"), sent("@SourceSubKey"), sent("@ItemID")})
+        Assert.Equal({"1", "20", "2", "4"}, Values(sent, "@SourceTypeID", "@SourceKey", "@SourceSubKey", "@ItemID"))
         Assert.Contains("<Length>12000</Length>", sent("@XML"))
         nesting.DeleteNest(1, 20)
-        Assert.Equal({"1", "20"}, {StandIn.Sent("p_obj_nest_delete_result")("@SourceTypeID"), StandIn.Sent("p_obj_nest_delete_result")("@SourceKey")})
+        Assert.Equal({"1", "20"}, SentValues("p_obj_nest_delete_result", "@SourceTypeID", "@SourceKey"))
     End Sub
 
     <Fact>
@@ -149,9 +149,9 @@ Partial Public Class ItemTests
         Assert.Equal(2, edi.GetSuppliers(1, items).Tables(0).Rows.Count)
         Assert.Contains("<ItemID>5</ItemID>", StandIn.Sent("p_obj_Production_EDI_Suppliers_Select")("@SourceItems"))
         Assert.Equal(7, edi.GetSuppliersNotSentTo("B7", 10, 6).Tables(0).Rows(0)(0))
-        Assert.Equal({"B7", "10", "6"}, {StandIn.Sent("p_obj_Production_EDI_Suppliers_Select_Not_Sent_To")("@EDIBatchNo"), StandIn.Sent("p_obj_Production_EDI_Suppliers_Select_Not_Sent_To")("@ContractID"), StandIn.Sent("p_obj_Production_EDI_Suppliers_Select_Not_Sent_To")("@NestingResultID")})
+        Assert.Equal({"B7", "10", "6"}, SentValues("p_obj_Production_EDI_Suppliers_Select_Not_Sent_To", "@EDIBatchNo", "@ContractID", "@NestingResultID"))
         Assert.Equal(2, edi.GetSentEDIFiles(1, "10,11", 2).Tables(0).Rows.Count)
-        Assert.Equal({"1", "10,11", "2", "0"}, {StandIn.Sent("p_obj_production_edifiles_sent")("@LicenceMode"), StandIn.Sent("p_obj_production_edifiles_sent")("@ContractIDs"), StandIn.Sent("p_obj_production_edifiles_sent")("@ContractListingTypeID"), StandIn.Sent("p_obj_production_edifiles_sent")("@ExportEdiFile")})
+        Assert.Equal({"1", "10,11", "2", "0"}, SentValues("p_obj_production_edifiles_sent", "@LicenceMode", "@ContractIDs", "@ContractListingTypeID", "@ExportEdiFile"))
         Assert.Equal(3, edi.GetReceivedEDIFiles(1).Tables(0).Rows(0)(0))
         Assert.Equal("0", StandIn.Sent("p_obj_production_edifiles_received")("@CadInterfaceTypeID"))
         Assert.Equal(1, edi.ReceivedEDIFileCount(1).Tables(0).Rows(0)(0))
@@ -168,7 +168,7 @@ Partial Public Class ItemTests
         Assert.Equal(2, bars.Tables("ParentBar").Rows(0).GetChildRows("Marks").Length)
         Assert.True(bars.Relations("Marks").Nested)
         Assert.Equal("PurchaseOrders", Names(edi.EDIFileNestingInsert(12, 6, items, 2, True)))
-        Assert.Equal({"2", "1"}, {StandIn.Sent("p_obj_production_edifiles_nesting_insert")("@CadInterfaceTypeID"), StandIn.Sent("p_obj_production_edifiles_nesting_insert")("@AutoReleasePO")})
+        Assert.Equal({"2", "1"}, SentValues("p_obj_production_edifiles_nesting_insert", "@CadInterfaceTypeID", "@AutoReleasePO"))
         Assert.Equal(1, edi.EDIFileSalesOrderInsert(10, Data(StandIn.MakeTable("SalesOrder", "SalesOrderID,ItemID", {0, 4}, {0, 5}))))
         Assert.Equal("10", StandIn.Sent("p_obj_contractnesting_salesorder_insert")("@ContractID"))
         Assert.Equal("EMail,Table", Names(edi.EDIFileSendAgain(6, 10, 7)))
@@ -177,7 +177,7 @@ Partial Public Class ItemTests
         Assert.Equal(1, edi.EDIFileCancel(12).Tables(0).Rows(0)(0))
         Dim file = edi.GetEDIFileData(12, 1, 2)
         Assert.Equal({"CADFile", "Item"}, {file.DataSetName, Names(file)})
-        Assert.Equal({"12", "1", "2"}, {StandIn.Sent("p_obj_production_edifile_getfromtable")("@EDIFileID"), StandIn.Sent("p_obj_production_edifile_getfromtable")("@FileType"), StandIn.Sent("p_obj_production_edifile_getfromtable")("@SentReceived")})
+        Assert.Equal({"12", "1", "2"}, SentValues("p_obj_production_edifile_getfromtable", "@EDIFileID", "@FileType", "@SentReceived"))
         edi.UpdateEDIFileToSent(12, 1)
         Assert.Equal("1", StandIn.Sent("p_obj_production_edifiles_updatetosent")("@LicenceMode"))
         edi.EDIFileCheckIfSent(12)

@@ -16,11 +16,11 @@ Partial Public Class ItemTests
         Dim record = stock.GetByID(2)
         Assert.Equal("InventoryObject", record.DataSetName)
         Assert.Equal("UB 254", record.Tables("Inventory").Rows(0)("Name"))
-        Assert.Equal({"-1", "-1"}, {StandIn.Sent("p_obj_iteminventory_getbyid")("@ItemInventoryTrackingGuidID"), StandIn.Sent("p_obj_iteminventory_getbyid")("@ItemLocationTypeID")})
+        Assert.Equal({"-1", "-1"}, SentValues("p_obj_iteminventory_getbyid", "@ItemInventoryTrackingGuidID", "@ItemLocationTypeID"))
         stock.ItemInventoryTrackingGuidID = 12
         stock.ItemLocationTypeID = 3
         stock.GetByID(2, True)
-        Assert.Equal({"12", "3", "1"}, {StandIn.Sent("p_obj_iteminventory_getbyid")("@ItemInventoryTrackingGuidID"), StandIn.Sent("p_obj_iteminventory_getbyid")("@ItemLocationTypeID"), StandIn.Sent("p_obj_iteminventory_getbyid")("@CancelRecentlyUsed")})
+        Assert.Equal({"12", "3", "1"}, SentValues("p_obj_iteminventory_getbyid", "@ItemInventoryTrackingGuidID", "@ItemLocationTypeID", "@CancelRecentlyUsed"))
         stock.Update(record, "moved")
         Assert.Contains("<Notes>|~b|~</Notes>", StandIn.Sent("p_obj_iteminventory_update")("@XML"))
         Assert.Equal("moved", StandIn.Sent("p_obj_iteminventory_update")("@TransactionDescription"))
@@ -64,7 +64,7 @@ Partial Public Class ItemTests
         Dim ids = Data(StandIn.MakeTable("Inventory", "ItemInventoryID", {1}, {2}))
         stock.BatchUpdatePricing(ids, 2, 7.5, "rise")
         Dim sent = StandIn.Sent("p_obj_ItemInventory_updatePricing")
-        Assert.Equal({"2", "7.5", "rise"}, {sent("@changetype"), sent("@changeValue"), sent("@changeDescription")})
+        Assert.Equal({"2", "7.5", "rise"}, Values(sent, "@changetype", "@changeValue", "@changeDescription"))
         Assert.Contains("<ItemInventoryID>2</ItemInventoryID>", sent("@XML"))
         stock.BatchUpdateItemProperties(ids, "", Nothing, "", " Mill A ")
         sent = StandIn.Sent("p_obj_ItemInventory_BatchUpdate")
@@ -73,7 +73,7 @@ Partial Public Class ItemTests
         Assert.Equal("Mill A", sent("@MillOrigin"))
         stock.BatchUpdateItemProperties(ids, Nothing, "C1", "UK", "  ")
         sent = StandIn.Sent("p_obj_ItemInventory_BatchUpdate")
-        Assert.Equal({"C1", "UK"}, {sent("@CastReference"), sent("@CountryOfOrigin")})
+        Assert.Equal({"C1", "UK"}, Values(sent, "@CastReference", "@CountryOfOrigin"))
         Assert.False(sent.ContainsKey("@CEMark") OrElse sent.ContainsKey("@MillOrigin"))
     End Sub
 
@@ -86,7 +86,7 @@ Partial Public Class ItemTests
             StandIn.Load(StandIn.MakeTable(p, "InventoryBarcodeListingID", {1}, {2}), StandIn.MakeTable(p & "_2", "Field", {"Length"}), StandIn.MakeTable(p & "_3", "RecordType,Count", {"Item", 2}))
         Next
         stock.InventoryReconciliationParse(Data(StandIn.MakeTable("Barcode", "Code", {"A1"}, {"A2"})), session, 3)
-        Assert.Equal({"3", session}, {StandIn.Sent("p_obj_inventory_reconciliation_parse")("@BarcodeInterfaceID"), StandIn.Sent("p_obj_inventory_reconciliation_parse")("@SessionGuid")})
+        Assert.Equal({"3", session}, SentValues("p_obj_inventory_reconciliation_parse", "@BarcodeInterfaceID", "@SessionGuid"))
         Assert.Equal("BarcodeUploads,BarcodeUploads_Meta,RecordTypeCounts", Names(stock.BarcodeListingGet(session, True)))
         Assert.Equal("1", StandIn.Sent("p_obj_inventory_reconciliation_get")("@CheckExistingImports"))
 
@@ -99,7 +99,7 @@ Partial Public Class ItemTests
         Assert.Equal("Item", actions.Tables(0).Rows(0)("RecordType"))
         Assert.Equal(2, changed.Tables(0).Columns.Count)
         Dim sent = StandIn.Sent("p_obj_inventory_reconciliation_action")
-        Assert.Equal({"1", "0", "1"}, {sent("@IgnoreItems"), sent("@ReviseItems"), sent("@RemoveItems")})
+        Assert.Equal({"1", "0", "1"}, Values(sent, "@IgnoreItems", "@ReviseItems", "@RemoveItems"))
         stock.BarcodeListingCommit(session, False, Nothing, False, False, False)
         Assert.False(StandIn.Sent("p_obj_inventory_reconciliation_action").ContainsKey("@XML"))
         ' The stand-in reads every *_delete as a delete of @XML rows, so this call fails there after being recorded.
@@ -127,7 +127,7 @@ Partial Public Class ItemTests
         StandIn.Load(StandIn.MakeTable("p_obj_contract_getsitelocation", "ItemLocationID", {14}))
         Assert.Equal(14, transfers.GetContractLocation(1, 2, 3))
         Dim sent = StandIn.Sent("p_obj_contract_getsitelocation")
-        Assert.Equal({"1", "2", "3"}, {sent("@ContractMarkPhaseLotID"), sent("@ContractMarkPhaseLotItemID"), sent("@ItemReservationID")})
+        Assert.Equal({"1", "2", "3"}, Values(sent, "@ContractMarkPhaseLotID", "@ContractMarkPhaseLotItemID", "@ItemReservationID"))
     End Sub
 
     <Fact>
@@ -144,7 +144,7 @@ Partial Public Class ItemTests
         Assert.Equal("CurrencyConversions", rates.Tables(0).TableName)
         Dim sent = StandIn.Sent("p_obj_currencyconversions")
         Assert.Equal("<NewDataSet>  <Currency>    <CurrencyID>3</CurrencyID>  </Currency>  <Currency>    <CurrencyID>7</CurrencyID>  </Currency></NewDataSet>", sent("@XML").Replace(vbCr, "").Replace(vbLf, ""))
-        Assert.Equal({"2", "2026-12-01T00:00:00"}, {sent("@ToFacilityID"), sent("@ExchangeRateDate")})
+        Assert.Equal({"2", "2026-12-01T00:00:00"}, Values(sent, "@ToFacilityID", "@ExchangeRateDate"))
     End Sub
 
     <Fact>
@@ -206,13 +206,13 @@ Partial Public Class ItemTests
         Assert.Equal(2, receipts.GetCompletedWorkOrders(9, 0, "W*", 0).Tables(0).Rows.Count)
         Dim sent = StandIn.Sent(p & "get_completed_workorders")
         Assert.False(sent.ContainsKey("@ID"))
-        Assert.Equal({"9", "W*", "-1", "-1"}, {sent("@TransactionID"), sent("@Name"), sent("@ContractID"), sent("@SectionTypeID")})
+        Assert.Equal({"9", "W*", "-1", "-1"}, Values(sent, "@TransactionID", "@Name", "@ContractID", "@SectionTypeID"))
         receipts.GetCompletedWorkOrders(9, 5, "", 3, 4)
         sent = StandIn.Sent(p & "get_completed_workorders")
-        Assert.Equal({"5", "3", "4"}, {sent("@ID"), sent("@ContractID"), sent("@SectionTypeID")})
+        Assert.Equal({"5", "3", "4"}, Values(sent, "@ID", "@ContractID", "@SectionTypeID"))
         Assert.Equal(3, receipts.AddWorkOrder(9, 100).Tables(0).Rows(0)("LineID"))
         sent = StandIn.Sent(p & "add_line")
-        Assert.Equal({"9", "100", "1"}, {sent("@TransactionID"), sent("@ProductionWorkOrderID"), sent("@CreationSource")})
+        Assert.Equal({"9", "100", "1"}, Values(sent, "@TransactionID", "@ProductionWorkOrderID", "@CreationSource"))
         Assert.False(sent.ContainsKey("@Quantity"))
         receipts.AddWorkOrder(9, 100, 0, 4)
         Assert.Equal("4", StandIn.Sent(p & "add_line")("@Quantity"))

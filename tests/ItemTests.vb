@@ -6,6 +6,15 @@ Partial Public Class ItemTests
         Return result
     End Function
 
+    ''' <summary>The values the last call of a procedure sent under these parameter names.</summary>
+    Private Shared Function SentValues(procedure As String, ParamArray keys() As String) As String()
+        Return Values(StandIn.Sent(procedure), keys)
+    End Function
+
+    Private Shared Function Values(sent As Dictionary(Of String, String), ParamArray keys() As String) As String()
+        Return keys.Select(Function(k) sent(k)).ToArray()
+    End Function
+
     Private Shared Function Lower(names As IEnumerable(Of String)) As String
         Return String.Join(",", names).ToLowerInvariant()
     End Function
@@ -117,7 +126,7 @@ Partial Public Class ItemTests
         items.CopySupplierLengths(batch, 5, 6, 1, 9)
         Dim copied = StandIn.Sent("p_obj_item_copysupplierlengths")
         Assert.Equal("<NewDataSet>  <Item>    <ItemID>1</ItemID>  </Item>  <Item>    <ItemID>2</ItemID>  </Item></NewDataSet>", copied("@XML").Replace(vbCr, "").Replace(vbLf, ""))
-        Assert.Equal({"5", "6", "9"}, {copied("@OriginalSupplier"), copied("@NewSupplier"), copied("@NewContract")})
+        Assert.Equal({"5", "6", "9"}, Values(copied, "@OriginalSupplier", "@NewSupplier", "@NewContract"))
         Assert.False(copied.ContainsKey("@OriginalContract"))
         Assert.Equal(3, batch.Tables(0).Columns.Count)
     End Sub
@@ -179,12 +188,12 @@ Partial Public Class ItemTests
         Assert.Equal(2, items.GetAlternateGradeItems(4).Tables(0).Rows.Count)
         Assert.Equal("203x133", items.ItemGetSteelPickerSectionSize(3).Tables(0).Rows(0)(0))
         Assert.Equal("S355", items.ItemGetSteelPickerGrade(3, "203x133").Tables(0).Rows(0)(0))
-        Assert.Equal({"3", "203x133", "0"}, {StandIn.Sent("p_obj_item_get_steelpicker_grade")("@id"), StandIn.Sent("p_obj_item_get_steelpicker_grade")("@SectionSize"), StandIn.Sent("p_obj_item_get_steelpicker_grade")("@ItemID")})
+        Assert.Equal({"3", "203x133", "0"}, SentValues("p_obj_item_get_steelpicker_grade", "@id", "@SectionSize", "@ItemID"))
         Dim itemRows = Data(StandIn.MakeTable("Item", "ItemID,SourceItemCrossReference,Name", {DBNull.Value, "6' bar", "x"}, {DBNull.Value, "UB", "y"}, {9, "UB", "z"}, {DBNull.Value, "PFC", "w"}))
         Assert.True(items.CheckForLinear(itemRows))
         Dim rates = items.ItemGetRates(itemRows, 2)
         Assert.Equal("Items", rates.Tables(0).TableName)
-        Assert.Equal({"2", "1"}, {StandIn.Sent("p_obj_item_get_rates")("@GetRateOption"), StandIn.Sent("p_obj_item_get_rates")("@FacilityID")})
+        Assert.Equal({"2", "1"}, SentValues("p_obj_item_get_rates", "@GetRateOption", "@FacilityID"))
         items.CheckItemsExist(itemRows)
         Assert.Equal("40,41,9,", String.Join(",", itemRows.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("ItemID").ToString())))
         Assert.DoesNotContain("<Name>", StandIn.Sent("p_obj_item_check_items_exist")("@XML"))
@@ -225,7 +234,7 @@ Partial Public Class ItemTests
         Assert.Equal(0.0, items.GetArea(4, 2, 6000, 100, 3))
         Assert.Equal("3", StandIn.Sent("p_obj_item_get_area")("@tnOrderUnitID"))
         Assert.Equal(99.0, items.GetValue(4, 2, 6000, 0, 25.5, 3.9, 1, 2))
-        Assert.Equal({"25.5", "3.9", "2"}, {StandIn.Sent("p_obj_item_get_value")("@tnKG"), StandIn.Sent("p_obj_item_get_value")("@tnUnitPrice"), StandIn.Sent("p_obj_item_get_value")("@tnOrderUnitID")})
+        Assert.Equal({"25.5", "3.9", "2"}, SentValues("p_obj_item_get_value", "@tnKG", "@tnUnitPrice", "@tnOrderUnitID"))
         Assert.Equal(4.0, items.GetUnitPrice(2.0, 6000.0, 1, 0.5, 25.5, 99.0))
         Assert.Equal("99", StandIn.Sent("p_obj_item_get_unit_price_without_itemid")("@TotalValue"))
         Assert.Equal(5.0, items.GetUnitPrice(4, 2.0, 6000.0, 0.0, 25.5, 99.0, 1))
