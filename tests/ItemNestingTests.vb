@@ -46,8 +46,7 @@ Partial Public Class ItemTests
         Assert.Equal("Lengths", Names(suppliers.GetLengthsList(session, items)))
         suppliers.UpdateLengths(session, items)
         Assert.Equal(session, StandIn.Sent("p_obj_essentials_itemsuppliers_updatelengths")("@SessionGUID"))
-        ' The stand-in reads every *_update as an update of @XML rows, so this call fails there after being recorded.
-        Assert.ThrowsAny(Of Exception)(Sub() suppliers.UpdateItemSuppliers(session))
+        suppliers.UpdateItemSuppliers(session)
         Assert.Equal({"tester", session}, SentValues("p_obj_essentials_itemsuppliers_update", "@username", "@SessionGUID"))
         suppliers.CleanUpWorkArea(session)
         Assert.Equal(session, StandIn.Sent("p_obj_essentials_itemsuppliers_cleanup")("@SessionGUID"))

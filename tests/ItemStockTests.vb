@@ -102,8 +102,7 @@ Partial Public Class ItemTests
         Assert.Equal({"1", "0", "1"}, Values(sent, "@IgnoreItems", "@ReviseItems", "@RemoveItems"))
         stock.BarcodeListingCommit(session, False, Nothing, False, False, False)
         Assert.False(StandIn.Sent("p_obj_inventory_reconciliation_action").ContainsKey("@XML"))
-        ' The stand-in reads every *_delete as a delete of @XML rows, so this call fails there after being recorded.
-        Assert.ThrowsAny(Of Exception)(Sub() stock.RemoveTempWizardRecords(session))
+        stock.RemoveTempWizardRecords(session)
         Assert.Equal(session, StandIn.Sent("p_obj_inventory_reconciliation_delete")("@SessionGUID"))
     End Sub
 
