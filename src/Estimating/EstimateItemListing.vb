@@ -71,7 +71,7 @@ Public Class EstimateItemListing
         StoredProcDelete = "p_obj_estimate_itemlisting_delete"
         StoredProcSearch = ""
         StoredProcGetByID = "p_obj_estimate_itemlisting_getbyid"
-        StoredProcDeleteByID = "p_obj_estimate_itemlistingn_deletebyid"
+        StoredProcDeleteByID = "p_obj_estimate_itemlisting_deletebyid"
     End Sub
 
 #End Region
