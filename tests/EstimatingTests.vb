@@ -29,6 +29,8 @@ Partial Public Class EstimatingTests
             Dim hits = item.Search({10, DBNull.Value, "Alp*"})
             Assert.Equal(searchAlias, hits.Tables(0).TableName)
             Assert.Equal("Alpha", hits.Tables(0).Rows.Cast(Of DataRow).Single()("Name"))
+        Else
+            Assert.Equal("This object does not support Search functionality", Assert.Throws(Of Exception)(Sub() item.Search({10, DBNull.Value, ""})).Message)
         End If
         item.Delete(1)
         Assert.Equal(0, item.GetByID(1).Tables(0).Rows.Count)
@@ -47,6 +49,8 @@ Partial Public Class EstimatingTests
             IO.File.Delete(file)
             Assert.Contains("<Name>B</Name>", StandIn.Sent(prefix & "_import")("@XML"))
             expected.AddRange({prefix & "_export", prefix & "_import", prefix & "_import"})
+        Else
+            Assert.Equal("This object does not support export functionality", Assert.Throws(Of Exception)(Function() item.Export()).Message)
         End If
         Assert.Equal(expected, StandIn.Procedures().Select(Function(p) p.ToLowerInvariant()))
     End Sub
@@ -369,8 +373,8 @@ Partial Public Class EstimatingTests
 
     <Fact>
     Public Sub Est16_ItemUsages()
+        Crud(New Estimating.ItemUsage("tester", StandIn.Url, True), "p_obj_itemusage", "ItemUsage,ItemUsage_Meta", "Estimate", True)
         Dim usage As New Estimating.ItemUsage("tester", StandIn.Url)
-        Crud(usage, "p_obj_itemusage", "ItemUsage,ItemUsage_Meta", Nothing, True)
 
         StandIn.Load(StandIn.MakeTable("p_obj_itemusage_search_Grouped", "ItemUsageID,Name", {1, "Beam"}, {2, "Column"}),
                      StandIn.MakeTable("p_obj_itemusage_search_ex", "ItemUsageID", {1}), StandIn.MakeTable("p_obj_itemusage_getby_itemid", "ItemUsageID", {1}, {2}))

@@ -269,13 +269,10 @@ Partial Public Class EstimatingTests
     End Sub
 
     <Fact>
-    Public Sub ItemUsage_SearchFormAndCopyOntoItself()
+    Public Sub ItemUsage_CopyOntoItselfCallsNothing()
         StandIn.Reset()
-        StandIn.Load(StandIn.MakeTable("ItemUsage", "ItemUsageID,Name", {1, "Beam"}, {2, "Brace"}))
-        Dim plain As New Estimating.ItemUsage("tester", StandIn.Url, True)
-        Assert.Equal(2, plain.Search({10, DBNull.Value, "B*"}).Tables(0).Rows.Count)
-        plain.BatchUpdate_CopyUsage(2, 2, True, True, True)
-        Assert.Equal({"p_obj_itemusage_search"}, StandIn.Procedures())
+        Call New Estimating.ItemUsage("tester", StandIn.Url).BatchUpdate_CopyUsage(2, 2, True, True, True)
+        Assert.Empty(StandIn.Procedures())
     End Sub
 
     <Fact>
