@@ -118,8 +118,7 @@ Partial Public Class EstimatingTests
         Assert.Equal("1", StandIn.Sent("p_obj_estimate_cadlisting_load")("@PersistCrossReferences"))
         estimate.CADListingCreateEstimate(listing, "Hall", 1, True, 2, "g2")
         Assert.Equal("g2", StandIn.Sent("p_obj_estimate_cadlisting_load")("@SessionGUID"))
-        ' The stand-in reads @XML for every *_delete verb, so it refuses this call after recording it.
-        Assert.ThrowsAny(Of Exception)(Sub() estimate.CADListingDelete(4, "g1", True))
+        estimate.CADListingDelete(4, "g1", True)
         Assert.Equal({"4", "1", "g1"}, {"@ID", "@NewEstimate", "@SessionGUID"}.Select(Function(k) StandIn.Sent("p_obj_estimate_cadlisting_delete")(k)))
         Assert.Equal({"parse", "get", "plate_logic", "load", "load", "delete"}, StandIn.Procedures().Select(Function(p) p.Substring(26)))
     End Sub
@@ -295,8 +294,7 @@ Partial Public Class EstimatingTests
         Dim assembly = listing.GetAssembly(31)
         Assert.Equal({"Assembly", "Table1"}, Names(assembly))
         Assert.Equal("ItemListingObject|31", assembly.DataSetName & "|" & StandIn.Sent("p_obj_estimate_itemlisting_assembly_get")("@ItemListingID"))
-        ' The stand-in reads @XML for every *_update and *_insert verb, so it refuses these calls after recording them.
-        Assert.ThrowsAny(Of Exception)(Sub() listing.UpdateAssembly("a1", "Truss B", "Roof truss", 6))
+        listing.UpdateAssembly("a1", "Truss B", "Roof truss", 6)
         sent = StandIn.Sent("p_obj_estimate_itemlisting_assembly_update")
         Assert.Equal({"a1", "Truss B", "6"}, {sent("@AssemblyGUID"), sent("@AssemblyName"), sent("@AssemblyQuantity")})
     End Sub
@@ -350,7 +348,7 @@ Partial Public Class EstimatingTests
         Assert.Equal({"EstimateAssemblyItemExtra", "EstimateAssemblyItemExtra_Meta"}, Names(extras))
         Assert.Equal("EstimateAssemblyItemObject", extras.DataSetName)
         Assert.Equal({"EstimateAssemblyItemFitting", "EstimateAssemblyItemFitting_Meta"}, Names(item.GetFittings(1)))
-        Assert.ThrowsAny(Of Exception)(Sub() fitting.AddFittingGroup(1, 6, 3))
+        fitting.AddFittingGroup(1, 6, 3)
         Dim sent = StandIn.Sent("p_obj_estimateassemblyitemfittinggroup_insert")
         Assert.Equal({"1", "6", "3"}, {sent("@EstimateAssemblyItemID"), sent("@FittingGroupID"), sent("@Quantity")})
     End Sub

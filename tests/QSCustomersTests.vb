@@ -45,10 +45,9 @@ Partial Public Class EstimatingTests
         sent = StandIn.Sent("p_obj_qs_analysis_move_items")
         Assert.Equal("2|1", sent("@QSToAnalysisCategoryID") & "|" & sent("@QSFromAnalysisCategoryID"))
         Assert.Contains("<ListingID>5</ListingID>", sent("@Listings"))
-        ' The stand-in reads @XML for every *_delete verb, so it refuses these two calls after recording them.
-        Assert.ThrowsAny(Of Exception)(Sub() analysis.DeleteCategory(2))
+        analysis.DeleteCategory(2)
         Assert.Equal("2", StandIn.Sent("p_obj_qs_analysis_category_delete")("@QSAnalysisCategoryID"))
-        Assert.ThrowsAny(Of Exception)(Sub() analysis.DeleteRevisedListingItem(3, 6))
+        analysis.DeleteRevisedListingItem(3, 6)
         Assert.Equal("6", StandIn.Sent("p_obj_qs_analysis_revised_listing_delete")("@MarkItemID"))
 
         Assert.Equal(61, category.AddExistingCategory(3, 7, "Beams", "All beams"))
