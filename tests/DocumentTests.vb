@@ -383,12 +383,6 @@ Public Class DocumentTests
         Next
     End Sub
 
-    Friend Shared Function Data(ParamArray tables() As DataTable) As DataSet
-        Dim result As New DataSet()
-        result.Tables.AddRange(tables)
-        Return result
-    End Function
-
     Friend Shared Function NewFolder() As String
         Dim dir = IO.Path.Combine(IO.Path.GetTempPath(), "doc-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(dir)

@@ -62,10 +62,6 @@ Partial Public Class EstimatingTests
         Return result
     End Function
 
-    Private Shared Function Names(data As DataSet) As String()
-        Return data.Tables.Cast(Of DataTable).Select(Function(t) t.TableName).ToArray()
-    End Function
-
     <Fact>
     Public Sub Est01_Estimates_CrudSaveAsNewSummaryNextName()
         Dim estimate As New Estimating.Estimate("tester", StandIn.Url)

@@ -1,11 +1,5 @@
 ''' <summary>ITEM jobs: items, stock, code tables, Essentials, nesting and EDI, run as a caller runs them.</summary>
 Partial Public Class ItemTests
-    Private Shared Function Data(ParamArray tables() As DataTable) As DataSet
-        Dim result As New DataSet()
-        result.Tables.AddRange(tables)
-        Return result
-    End Function
-
     ''' <summary>The values the last call of a procedure sent under these parameter names.</summary>
     Private Shared Function SentValues(procedure As String, ParamArray keys() As String) As String()
         Return Values(StandIn.Sent(procedure), keys)

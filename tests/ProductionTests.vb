@@ -25,10 +25,6 @@ Public Class ProductionTests
         StandIn.Load(replies)
     End Sub
 
-    Private Shared Function Names(data As DataSet) As String()
-        Return data.Tables.Cast(Of DataTable).Select(Function(table) table.TableName).ToArray()
-    End Function
-
     Private Shared Function Count(text As String, part As String) As Integer
         Return System.Text.RegularExpressions.Regex.Matches(text, System.Text.RegularExpressions.Regex.Escape(part)).Count
     End Function

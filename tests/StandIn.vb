@@ -64,6 +64,20 @@ Public Module StandIn
         Return result
     End Function
 
+    ''' <summary>A DataSet holding these tables.</summary>
+    Public Function Data(ParamArray tables() As DataTable) As DataSet
+        Dim result As New DataSet()
+        For Each table In tables
+            result.Tables.Add(table)
+        Next
+        Return result
+    End Function
+
+    ''' <summary>The names of a DataSet's tables, in order.</summary>
+    Public Function Names(data As DataSet) As String()
+        Return data.Tables.Cast(Of DataTable).Select(Function(t) t.TableName).ToArray()
+    End Function
+
     ''' <summary>Every command the stand-in received since the last reset, in order.</summary>
     Public Function Commands() As List(Of XmlElement)
         Dim client As New VelveTra.SelvaTo.StruMISRemoteConnection() With {.Url = Url}

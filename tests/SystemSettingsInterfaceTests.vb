@@ -2,18 +2,6 @@
 Public Class SystemSettingsInterfaceTests
     Private Const Who As String = "tester"
 
-    Private Shared Function Data(ParamArray tables() As DataTable) As DataSet
-        Dim result As New DataSet()
-        For Each table In tables
-            result.Tables.Add(table)
-        Next
-        Return result
-    End Function
-
-    Private Shared Function Names(data As DataSet) As String()
-        Return data.Tables.Cast(Of DataTable).Select(Function(t) t.TableName).ToArray()
-    End Function
-
     Private Shared Sub FailOn(procedure As String, message As String)
         StandIn.Load(StandIn.MakeTable("stub_errors", "Procedure,Message", {procedure, message}))
     End Sub

@@ -2,14 +2,6 @@
 Public Class SystemSettingsTests
     Private Const Who As String = "tester"
 
-    Private Shared Function Data(ParamArray tables() As DataTable) As DataSet
-        Dim result As New DataSet()
-        For Each table In tables
-            result.Tables.Add(table)
-        Next
-        Return result
-    End Function
-
     ''' <summary>Runs a call; False when the class has no procedure for it ("does not support").</summary>
     Private Shared Function Runs(action As Action) As Boolean
         Try
