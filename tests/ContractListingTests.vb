@@ -72,9 +72,10 @@ Partial Public Class ContractTests
         Assert.Empty(listing.GetUserFieldData(3).Tables(0).Rows)
         listing.UpdateUserFieldData(3, Ds(T("Data", "ColumnName,Value", {"String1", "a"}, {"String2", "b"})))
         listing.UpdateUserFields(Ds(T("Fields", "ColumnName,Label,Active,Mandatory", {"String1", "Paint", True, False})))
-        listing.UpdateUserRestrictionData(3, Ds(T("Restricted", "UserID", {1})))
+        Answers("p_obj_userrestriction_data_get", T("", "UserID", {1}), T("", "UserID", {1}))
+        listing.UpdateUserRestrictionData(3, listing.GetUserRestrictionData(3))
         Assert.Throws(Of Exception)(Sub() listing.DeleteUserRestrictionData(3))
-        For Each procedure In {"p_obj_userfield_get", "p_obj_userfield_data_get", "p_obj_userfield_data_update", "p_obj_userfield_update", "p_obj_userrestriction_data_update", "p_obj_userrestriction_data_delete"}
+        For Each procedure In {"p_obj_userfield_get", "p_obj_userfield_data_get", "p_obj_userfield_data_update", "p_obj_userfield_update", "p_obj_userrestriction_data_get", "p_obj_userrestriction_data_update", "p_obj_userrestriction_data_delete"}
             Assert.Equal("CustomerListing", Sent(procedure)("@SystemObjectName"))
         Next
         Assert.Equal("CustomerListing", listing.GetBusinessObjectName)

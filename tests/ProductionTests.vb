@@ -741,9 +741,13 @@ Public Class ProductionTests
         Was("p_obj_productionrequiredtask_updatewizard", "@DeleteAllTasks=1", "@InstanceMode=0", "@ExtractedData~<TaskID>2<")
         Assert.True(tasks.VerifyUserPermissions1(Base.BaseBusinessObject.enuSystemAction.Update))
         Was("p_sup_get_user_object_permissions", "@object=RequiredTask", "@action=Update")
-        Assert.Equal("ProductionRequiredTask", tasks.GetByID(2).Tables(0).TableName)
+        Answer("p_obj_userrestriction_data_get", Tables(2))
+        tasks.UpdateUserRestrictionData(4, tasks.GetUserRestrictionData(4))
         tasks.DeleteUserRestrictionData(4)
-        Was("p_obj_userrestriction_data_delete", "@SystemObjectName=RequiredTask", "@ID=4")
+        For Each verb In {"get", "update", "delete"}
+            Was("p_obj_userrestriction_data_" & verb, "@SystemObjectName=RequiredTask", "@ID=4")
+        Next
+        Assert.Equal("ProductionRequiredTask", tasks.GetByID(2).Tables(0).TableName)
 
         Dim extractor As New Production.ProductionRequiredTaskExtractor("tester", StandIn.Url)
         Answer("p_obj_productionrequiredtask_gettestitems", Tables(3))

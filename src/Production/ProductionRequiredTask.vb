@@ -43,8 +43,21 @@ Namespace Production
 		End Function
 
 		''' <summary>
-		''' Performs the same alias swap as VerifyUserPermissions1 around the base call.
+		''' The user-restriction calls perform the same alias swap as VerifyUserPermissions1 around
+		''' the base call.
 		''' </summary>
+		Public Overrides Function GetUserRestrictionData(ByVal PIntID As Integer, Optional ByVal FacilityID As Integer = 0) As DataSet
+			TableAlias1 = "RequiredTask"
+			GetUserRestrictionData = MyBase.GetUserRestrictionData(PIntID, FacilityID)
+			TableAlias1 = "ProductionRequiredTask"
+		End Function
+
+		Public Overrides Sub UpdateUserRestrictionData(ByVal tintEntityID As Integer, ByVal objDataSet As DataSet)
+			TableAlias1 = "RequiredTask"
+			MyBase.UpdateUserRestrictionData(tintEntityID, objDataSet)
+			TableAlias1 = "ProductionRequiredTask"
+		End Sub
+
 		Public Overrides Sub DeleteUserRestrictionData(ByVal tintEntityID As Integer)
 			TableAlias1 = "RequiredTask"
 			MyBase.DeleteUserRestrictionData(tintEntityID)

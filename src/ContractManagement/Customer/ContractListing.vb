@@ -297,6 +297,20 @@ Public Class ContractListing
             End Try
         End Sub
 
+        Public Overrides Function GetUserRestrictionData(ByVal PIntID As Integer, Optional ByVal FacilityID As Integer = 0) As DataSet
+
+            ' Same save-and-restore of TableAlias1 as in UpdateUserRestrictionData.
+            Dim tstrTableAlias1 As String = TableAlias1
+            Try
+                TableAlias1 = "CustomerListing"
+                Return MyBase.GetUserRestrictionData(PIntID, FacilityID)
+            Catch
+                Throw
+            Finally
+                TableAlias1 = tstrTableAlias1
+            End Try
+        End Function
+
         Public Overrides Sub DeleteUserRestrictionData(ByVal tintEntityID As Integer)
 
             ' Same save-and-restore of TableAlias1 as in UpdateUserRestrictionData.
