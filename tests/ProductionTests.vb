@@ -367,7 +367,6 @@ Public Class ProductionTests
         Assert.True(offcutInput.Tables(0).Columns.Contains("LinkID"))
         Assert.Equal(3, moves.Tables("NestingResultAllocation").Rows(0).GetChildRows("ItemSource").Length)
         moves.Tables("NestingResultItemListing").Rows(2)("Complete") = False
-        moves.AcceptChanges()
         control.MoveProcessesWithOffcuts(moves, ContractID:=5, pintEmployeeID:=7)
         Was(P & "move_processes_with_offcuts", "@ContractID=5", "@EmployeeID=7", "@xml^Complete")
         Dim sent = StandIn.Sent(P & "move_processes_with_offcuts")("@xml")

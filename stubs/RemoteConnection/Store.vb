@@ -247,6 +247,7 @@ Public Class Store
                     copy.TableName = "Table" & If(i = 0, "", i.ToString())
                     data.Tables.Add(copy)
                 Next
+                data.AcceptChanges()
                 Return data
         End Select
     End Function
