@@ -60,15 +60,11 @@ Public Class DatabaseTests
     End Sub
     <Fact>
     Public Sub AFaultItDoesNotUnpackIsLoggedToTheHostsTraceListeners()
-        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        probe.Start()
-        Dim port = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
-        probe.Stop()
         Dim written As New IO.StringWriter()
         Dim listener As New Diagnostics.TextWriterTraceListener(written)
         Diagnostics.Trace.Listeners.Add(listener)
         Try
-            Dim ex = Assert.ThrowsAny(Of Exception)(Sub() Call New Database("p_obj_test_nobody", "http://127.0.0.1:" & port & "/RemoteConnection.asmx").Execute(Database.ResultType.Scalar))
+            Dim ex = Assert.ThrowsAny(Of Exception)(Sub() Call New Database("p_obj_test_nobody", "http://127.0.0.1:" & StandIn.FreePort() & "/RemoteConnection.asmx").Execute(Database.ResultType.Scalar))
             Assert.Contains("Database.Execute()" & vbTab & ex.Message, written.ToString())
         Finally
             Diagnostics.Trace.Listeners.Remove(listener)

@@ -19,11 +19,16 @@ Public Module StandIn
     ''' <summary>Where the customer feedback stand-in keeps what it received (see stubs/RemoteConnection/Feedback.vb).</summary>
     Public ReadOnly Property FeedbackFolder As String = Path.Combine(Path.GetTempPath(), "velvetra-feedback-" & Guid.NewGuid().ToString("N"))
 
-    Private Function Start() As String
+    ''' <summary>A loopback port where nothing listens.</summary>
+    Public Function FreePort() As Integer
         Dim probe As New TcpListener(IPAddress.Loopback, 0)
         probe.Start()
-        Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
+        FreePort = CType(probe.LocalEndpoint, IPEndPoint).Port
         probe.Stop()
+    End Function
+
+    Private Function Start() As String
+        Dim port = FreePort()
         Dim exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "RemoteConnection.exe")
         Dim info As New ProcessStartInfo("mono", """" & exe & """ " & port & " parent=" & Diagnostics.Process.GetCurrentProcess().Id & " ""feedback=" & FeedbackFolder & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Dim process = Diagnostics.Process.Start(info)
