@@ -378,7 +378,8 @@ Namespace Base
         ''' <summary>
         ''' Sends the file's records to StoredProcImport in batches of pBatchSize. pBatchSize must
         ''' be 1 or more: below that the inner For adds nothing, iCount never advances and the While
-        ''' never ends. Progress and results reach the caller only through the three events.
+        ''' never ends. Progress and results reach the caller through the three events; the
+        ''' function returns True once every batch has been sent.
         ''' </summary>
         Public Overridable Function Import(ByVal pXMLFileName As String, Optional ByVal pBatchSize As Integer = 1, Optional ByVal tarrParameters() As Object = Nothing) As Boolean
             Dim objDB As Database
@@ -417,6 +418,8 @@ Namespace Base
                 xmlDoc.Load(sr)
             Catch ex As Exception
                 Throw New Exception("Invalid file format")
+            Finally
+                If sr IsNot Nothing Then sr.Close()
             End Try
 
             iTotalRecord = 0
@@ -516,6 +519,7 @@ Namespace Base
                         ds = Nothing
                     End If
                 End While
+                Import = True
 
             Catch ex As Exception
                 ' Exceptions raised during the batches are shown to the user and not rethrown; the
