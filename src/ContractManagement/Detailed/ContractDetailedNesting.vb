@@ -92,9 +92,9 @@ Namespace ContractManagement.Detailed
             RtnDS.Tables.Add("InventoryLocations")
             RtnDS.Tables("InventoryLocations").Columns.Add("InventoryLocationID", GetType(Integer))
 
-            ' Each comma-separated entry must parse as an integer. An empty InventoryLookup gives
-            ' one empty entry, and CInt throws on it.
-            arr = InventoryLookup.Split(",")
+            ' Each comma-separated entry must parse as an integer. Empty entries are skipped, so an
+            ' empty InventoryLookup gives no locations.
+            arr = InventoryLookup.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
             For Each str In arr
                 dr = RtnDS.Tables("InventoryLocations").NewRow
                 dr("InventoryLocationID") = CInt(str)
