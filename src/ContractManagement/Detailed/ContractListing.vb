@@ -573,15 +573,23 @@ Public Class ContractListing
 	End Function
 
 	Public Overrides Function GetUserFieldData(pIntID As Integer) As DataSet
-		' TableAlias1 is switched for the base call and not restored here or in GetUserFields.
-		' Later reads on this instance then name their DataSet ContractDetailedListingObject
-		' instead of ContractListingObject.
+		' TableAlias1 is switched for the base call and set back afterwards, here and in
+		' GetUserFields, so later reads on this instance still name their DataSet
+		' ContractListingObject.
 		Me.TableAlias1 = "ContractDetailedListing"
-		Return MyBase.GetUserFieldData(pIntID)
+		Try
+			Return MyBase.GetUserFieldData(pIntID)
+		Finally
+			Me.TableAlias1 = "ContractListing"
+		End Try
 	End Function
 	Public Overrides Function GetUserFields() As DataSet
 		Me.TableAlias1 = "ContractDetailedListing"
-		Return MyBase.GetUserFields()
+		Try
+			Return MyBase.GetUserFields()
+		Finally
+			Me.TableAlias1 = "ContractListing"
+		End Try
 	End Function
 	Public Overrides Sub UpdateUserFieldData(tintEntityID As Integer, objDataSet As DataSet)
 		' The base routines use TableAlias1, so it is swapped to the detailed listing name for the
