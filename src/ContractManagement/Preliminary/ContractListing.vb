@@ -101,17 +101,25 @@ Namespace ContractManagement.Preliminary
 
         ''' <summary>
         ''' User-field lookups use the ContractPrelimListing alias, the same name
-        ''' GetBusinessObjectName returns, not ContractListing. TableAlias1 is not set back here, so
-        ''' later calls on this instance see ContractPrelimListing.
+        ''' GetBusinessObjectName returns, not ContractListing. TableAlias1 is set back to
+        ''' ContractListing once the base call ends.
         ''' </summary>
         Public Overrides Function GetUserFieldData(pIntID As Integer) As DataSet
             Me.TableAlias1 = "ContractPrelimListing"
-            Return MyBase.GetUserFieldData(pIntID)
+            Try
+                Return MyBase.GetUserFieldData(pIntID)
+            Finally
+                Me.TableAlias1 = "ContractListing"
+            End Try
         End Function
 
         Public Overrides Function GetUserFields() As DataSet
             Me.TableAlias1 = "ContractPrelimListing"
-            Return MyBase.GetUserFields()
+            Try
+                Return MyBase.GetUserFields()
+            Finally
+                Me.TableAlias1 = "ContractListing"
+            End Try
         End Function
 
         ''' <summary>
