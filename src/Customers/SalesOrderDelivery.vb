@@ -138,13 +138,17 @@ Namespace Customers
         Public Overrides Function GetUserFieldData(pIntID As Integer) As DataSet
 
             TableAlias1 = "InventoryTransfer"
-            Return MyBase.GetUserFieldData(pIntID)
+            Dim objDataSet As DataSet = MyBase.GetUserFieldData(pIntID)
+            TableAlias1 = "SalesOrderDelivery"
+            Return objDataSet
         End Function
 
         Public Overrides Function GetUserFields() As DataSet
 
             TableAlias1 = "InventoryTransfer"
-            Return MyBase.GetUserFields()
+            Dim objDataSet As DataSet = MyBase.GetUserFields()
+            TableAlias1 = "SalesOrderDelivery"
+            Return objDataSet
         End Function
 
         Public Overrides Sub UpdateUserFieldData(tintEntityID As Integer, ByVal objDataSet As DataSet)
