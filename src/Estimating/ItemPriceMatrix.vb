@@ -46,8 +46,8 @@ Public Class ItemPriceMatrix
 
         objDataSet = objData.Execute(Database.ResultType.DataSet, False, True)
 
-        ' Named from TableAlias1. ImportItemExtraRates changes that alias, so after an import on
-        ' the same instance this becomes "ItemExtraRatesObject".
+        ' Named from TableAlias1. ImportItemExtraRates changes that alias only while its import
+        ' runs, and sets it back afterwards.
         objDataSet.DataSetName = TableAlias1 & "Object"
 
         'Rename the datatables
@@ -156,11 +156,16 @@ Public Class ItemPriceMatrix
     ''' <param name="tarrParameters"></param>
     ''' <returns></returns>
     Public Function ImportItemExtraRates(ByVal pXMLFileName As String, Optional ByVal pBatchSize As Integer = 1, Optional ByVal tarrParameters() As Object = Nothing) As Boolean
-        ' The import procedure and TableAlias1 both stay changed after this call. That also
-        ' changes the names later GetItemPriceMatrix calls give.
+        ' The import procedure stays changed after this call. TableAlias1 is set back once the
+        ' import ends, so later GetItemPriceMatrix calls keep their names.
         StoredProcImport = "p_obj_item_extra_rates_import"
+        Dim strTableAlias1 As String = TableAlias1
         TableAlias1 = "ItemExtraRates"
-        Return MyBase.Import(pXMLFileName, pBatchSize, tarrParameters)
+        Try
+            Return MyBase.Import(pXMLFileName, pBatchSize, tarrParameters)
+        Finally
+            TableAlias1 = strTableAlias1
+        End Try
     End Function
 End Class
 End Namespace
