@@ -64,8 +64,8 @@ Namespace Item
 
 
             ' Wraps the first row's Notes in |~ markers, so "cut to size" becomes "|~cut to
-            ' size|~". This changes the caller's DataSet in place, and the markers stay there
-            ' after a successful update.
+            ' size|~". This changes the caller's DataSet in place, and the markers are removed
+            ' again once the update has run.
             If tobjDataSet.Tables(0).Columns.Contains("Notes") AndAlso tobjDataSet.Tables(0).Rows.Count > 0 Then
                 tobjDataSet.Tables(0).Rows(0).Item("Notes") = "|~" & tobjDataSet.Tables(0).Rows(0).Item("Notes") & "|~"
             End If
@@ -79,6 +79,9 @@ Namespace Item
                 db.Add("@XML", tobjDataSet.GetXml)
                 db.Add("@TransactionDescription", strDescription)
                 db.Execute(Database.ResultType.Scalar, False, True)
+                If tobjDataSet.Tables(0).Columns.Contains("Notes") AndAlso tobjDataSet.Tables(0).Rows.Count > 0 Then
+                    tobjDataSet.Tables(0).Rows(0).Item("Notes") = tobjDataSet.Tables(0).Rows(0).Item("Notes").ToString().Replace("|~", "")
+                End If
             Catch ex As Exception
                 If tobjDataSet.Tables(0).Columns.Contains("Notes") AndAlso tobjDataSet.Tables(0).Rows.Count > 0 Then
                     ' Replace removes every |~ in the text, including any that were there before
@@ -198,6 +201,7 @@ Namespace Item
             db.Add("@Length", Length)
             db.Add("@Width", Width)
             db.Add("@IgnoreInventory", ignoreDS.GetXml())
+            ignoreDS.Tables.Remove(IgnoreInventory)
             Dim ds As DataSet = db.Execute(Database.ResultType.DataSet, False, True)
             'set default dataset name
             ds.DataSetName = "ItemSupplierObject"
