@@ -278,7 +278,7 @@ Partial Public Class ItemTests
         Assert.Equal("Item", items.GetBusinessObjectName)
         items.Import(file)
         Assert.Equal("<Import><Item><P>5</P></Item></Import>", StandIn.Sent("p_obj_item_import")("@XML"))
-        Assert.Equal("True", items.ImportUnitPrices(file & ".missing"))
+        Assert.Equal("False", items.ImportUnitPrices(file & ".missing"))
         Assert.Equal("p_obj_item_import", StandIn.Procedures().Last())
     End Sub
 End Class

@@ -488,13 +488,13 @@ Public Class Item
             Returned = MyBase.Import(pXMLFileName, pBatchSize)
 
         Catch ex As Exception
+            Returned = False
         Finally
             Me.StoredProcImport = StoredProc
             Me.TableAlias1 = TableAlias
         End Try
-        ' The exception is caught and dropped, so Returned keeps its starting True if Import
-        ' throws. Under Option Strict Off the Boolean is converted to the String return type,
-        ' giving "True" or "False".
+        ' If Import throws, the exception is caught and Returned is set to False. Under Option
+        ' Strict Off the Boolean is converted to the String return type, giving "True" or "False".
         Return Returned
     End Function
     Public Function ExportCustomerPrices() As String
@@ -522,6 +522,7 @@ Public Class Item
             Returned = MyBase.Import(pXMLFileName, pBatchSize)
 
         Catch ex As Exception
+            Returned = False
         Finally
             Me.StoredProcImport = StoredProc
             Me.TableAlias1 = TableAlias
@@ -564,6 +565,7 @@ Public Class Item
             Returned = MyBase.Import(pXMLFileName, pBatchSize)
 
         Catch ex As Exception
+            Returned = False
         Finally
             Me.StoredProcImport = StoredProc
             Me.TableAlias1 = TableAlias
