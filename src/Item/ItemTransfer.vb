@@ -41,11 +41,13 @@ Public Class ItemTransfer
     Public Overrides Function GetUserFieldData(pIntID As Integer) As DataSet
         TableAlias1 = "InventoryTransfer"
         GetUserFieldData = MyBase.GetUserFieldData(pIntID)
+        TableAlias1 = "ItemInventoryTransfer"
     End Function
 
     Public Overrides Function GetUserFields() As System.Data.DataSet
         TableAlias1 = "InventoryTransfer"
         GetUserFields = MyBase.GetUserFields
+        TableAlias1 = "ItemInventoryTransfer"
     End Function
     ''' <summary>
     ''' User field calls use the "InventoryTransfer" alias rather than the object's own. The update
