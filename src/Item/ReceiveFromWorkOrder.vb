@@ -86,6 +86,8 @@ Namespace Item
             objDatabase.Add("@UserName", UserName)
             objDatabase.Add("@TransactionID", pTransactionID)
             objDatabase.Add("@ProductionWorkOrderID", pProductionWorkOrderID)
+            ' A zero contract ID leaves @ProductionWorkOrderContractID out.
+            If pProductionWorkOrderContractID <> 0 Then objDatabase.Add("@ProductionWorkOrderContractID", pProductionWorkOrderContractID)
             ' Lines added here are always tagged with the MANUFACTURED creation source.
             objDatabase.Add("@CreationSource", WorkOrderCreationSources.MANUFACTURED)
             ' A zero quantity leaves @Quantity out.
