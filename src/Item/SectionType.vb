@@ -123,6 +123,10 @@ Public Class SectionType
             ' Any load failure surfaces as this message, and the original exception is dropped.
             Throw New System.Exception("Invalid file format")
 
+        Finally
+            If objXmlFile IsNot Nothing Then
+                objXmlFile.Close()
+            End If
         End Try
 
         regionCount = 0
@@ -214,6 +218,7 @@ Public Class SectionType
 
             End While
 
+            Import = True
 
         Catch theException As Exception
             ' The message is shown and the remaining batches are skipped. Finally still writes the
