@@ -66,12 +66,15 @@ Namespace Item
                     objXMLDoc.LoadXml(strXML)
                 Else
                     objXMLImportNode = objXMLDoc.ImportNode(objXMLExportDoc.SelectSingleNode("/root/SectionLibrary/Region/SectionType"), True)
-                    ' The region must already exist in the merged document, that is, it must have
-                    ' come from an earlier export.
+                    ' The region is added to the merged document if no earlier export brought it.
                     objXMLNode = objXMLDoc.SelectSingleNode("/root/SectionLibrary/Region[@RID=""" & strRegionID & """]")
-                    ' The absolute path counts SectionType nodes across the whole document. With 3
-                    ' in the document, the new node goes after this region's child at index 2.
-                    objXMLNode.InsertAfter(objXMLImportNode, objXMLNode.ChildNodes(objXMLNode.SelectNodes("/root/SectionLibrary/Region/SectionType").Count - 1))
+                    ' The new node goes after this region's last SectionType child.
+                    If objXMLNode Is Nothing Then
+                        objXMLNode = objXMLDoc.SelectSingleNode("/root/SectionLibrary").AppendChild(objXMLDoc.ImportNode(objXMLExportDoc.SelectSingleNode("/root/SectionLibrary/Region/SectionType").ParentNode, False))
+                        objXMLNode.AppendChild(objXMLImportNode)
+                    Else
+                        objXMLNode.InsertAfter(objXMLImportNode, objXMLNode.SelectSingleNode("SectionType[last()]"))
+                    End If
                 End If
             Next
 
@@ -98,7 +101,11 @@ Namespace Item
             objXMLTextReader.XmlResolver = Nothing
             Dim objXMLDoc As XmlDocument
             objXMLDoc = New XmlDocument
-            objXMLDoc.Load(objXMLTextReader)
+            Try
+                objXMLDoc.Load(objXMLTextReader)
+            Finally
+                objXMLTextReader.Close()
+            End Try
 
             Dim pobjDTree As New Database(StoredProcImport, ConnectString, True, False)
             Dim objDataSet As DataSet
