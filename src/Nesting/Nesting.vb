@@ -12,8 +12,8 @@ Public Class Nesting
     ''' </summary>
     Public ProductionWorkStationID As Integer
     ''' <summary>
-    ''' Set by Update when the data set had no workstation column. GetByID then overwrites the first
-    ''' row with the three values below.
+    ''' Set by Update when the data set had no workstation column; once set, each Update takes the
+    ''' three values below from the data set again. GetByID then overwrites the first row with them.
     ''' </summary>
     Public workstationvalueset As Boolean
     Public workstationsawblade As Double
@@ -117,6 +117,11 @@ Public Class Nesting
         ' match without regard to case, so both spellings refer to the same column.
         If DirectCast(tobjDataSet, DataSet).Tables(0).Columns.Contains("ProductionWorkStationID") Then
             CType(tobjDataSet, DataSet).Tables(0).Rows(0).Item("ProductionWorkstationID") = ProductionWorkStationID
+            If workstationvalueset = True Then
+                workstationsawblade = CDbl(CType(tobjDataSet, DataSet).Tables(0).Rows(0).Item("SawBladeThick"))
+                workstationendzone = CDbl(CType(tobjDataSet, DataSet).Tables(0).Rows(0).Item("GripEndZone"))
+                workstationAngleFillerGap = CDbl(CType(tobjDataSet, DataSet).Tables(0).Rows(0).Item("AngleFillerGap"))
+            End If
 
         Else
             ' Columns.Add without a type gives a string column. CDbl below throws if any of the
