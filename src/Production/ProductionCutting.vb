@@ -224,11 +224,13 @@ Namespace Production
         Public Overrides Function GetUserFieldData(pIntID As Integer) As DataSet
             TableAlias1 = "InventoryTransfer"
             GetUserFieldData = MyBase.GetUserFieldData(pIntID)
+            TableAlias1 = "ItemInventoryProduction"
         End Function
 
         Public Overrides Function GetUserFields() As DataSet
             TableAlias1 = "InventoryTransfer"
             GetUserFields = MyBase.GetUserFields()
+            TableAlias1 = "ItemInventoryProduction"
         End Function
 
         ''' <summary>
