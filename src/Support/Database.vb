@@ -145,7 +145,7 @@ Public Class Database
                ' closes the connection only while Transaction is Nothing. The caller has to commit
                ' and dispose it.
                If createTransaction Then
-                  Me.Transaction = mobjConnection.BeginTransaction
+                  Me.Transaction = If(otrnSnapshot, mobjConnection.BeginTransaction)
                   mobjCommand.Transaction = Transaction
                End If
 
@@ -273,7 +273,7 @@ Public Class Database
          If ConnectionType = EnuConnectionType.SQLConnection Then
             mobjCommand.Parameters.Add(astrName, SqlDbType.Float).Value = adblValue
          Else
-            AddXmlParameter(astrName, adblValue.ToString(), "Double")
+            AddXmlParameter(astrName, adblValue.ToString(Globalization.CultureInfo.InvariantCulture), "Double")
          End If
       Catch err As Exception
          [Global].Log(err.Message, "Database.Add()")
@@ -386,14 +386,14 @@ Public Class Database
             Case ResultType.DataReader
                If ConnectionType = EnuConnectionType.SQLConnection Then
                   Try
-                     objResults = mobjCommand.ExecuteReader
+                     objResults = mobjCommand.ExecuteReader(If(Transaction Is Nothing, CommandBehavior.CloseConnection, CommandBehavior.Default))
                   Catch ex As Exception
                      ' Error 1205 gets exactly one retry, after LogDeadlock has logged it and
                      ' normally slept 5000 ms. A second failure goes to the outer handler, which
                      ' rolls back the local transaction.
                      If TypeOf ex Is SqlException AndAlso CType(ex, SqlException).Errors.Count > 0 AndAlso CType(ex, SqlException).Errors(0).Number = 1205 Then
                         LogDeadlock(CType(ex, SqlException).Number, CType(ex, SqlException).ErrorCode, ex.Message)
-                        objResults = mobjCommand.ExecuteReader
+                        objResults = mobjCommand.ExecuteReader(If(Transaction Is Nothing, CommandBehavior.CloseConnection, CommandBehavior.Default))
                      Else
                         If TypeOf ex Is SqlException Then
                            ' Other SQL errors are still written to the deadlock log, but without
@@ -421,7 +421,8 @@ Public Class Database
                   objDataAdapter.SelectCommand = mobjCommand
 
                   If Not ablnReturnRecords Then
-                     objDataAdapter.Fill(objDataSet, 0, 0, "temp")
+                     objDataAdapter.Fill(objDataSet, 0, 1, "temp")
+                     objDataSet.Clear()
                   Else
                      Try
                         objDataAdapter.Fill(objDataSet)
@@ -441,7 +442,7 @@ Public Class Database
                   End If
 
                   objDataAdapter = Nothing
-                  Return objDataSet
+                  objResults = objDataSet
 
                Else
                   objWSData = New SelvaTo.StruMISRemoteConnection()
@@ -589,7 +590,7 @@ Public Class Database
          End Select
 
          ' Only reached on the SqlClient path. Every web-service branch returns from inside the
-         ' Select, and the DataSet branch does too.
+         ' Select.
          If ablnTransaction Then
             objTrans.Commit()
          End If
@@ -642,8 +643,9 @@ Public Class Database
       Finally
          If ConnectionType = EnuConnectionType.SQLConnection Then
             ' Without a constructor-created transaction, the command and connection are disposed
-            ' after this call, so the instance cannot execute again.
-            If Transaction Is Nothing Then
+            ' after this call (for a returned DataReader, the connection closes with the reader),
+            ' so the instance cannot execute again.
+            If Transaction Is Nothing AndAlso (aintResultType <> ResultType.DataReader OrElse objResults Is Nothing) Then
                mobjCommand.Dispose()
                mobjConnection.Close()
                mobjConnection.Dispose()
@@ -781,18 +783,9 @@ Public Class Database
 
    Private Function GetDatabaseFromConnectString(ByVal pConnectionString As String) As String
 
-      ' 16 is the length of "Initial Catalog=". For "...;Initial Catalog=Sales;..." the result is
-      ' "Sales". The name ends at the next ";" or at the end of the string.
-      Dim intStart As Integer = pConnectionString.IndexOf("Initial Catalog=") + 16
-      Dim intEnd As Integer
-
-      If pConnectionString.IndexOf(";", intStart) > 0 Then
-         intEnd = pConnectionString.IndexOf(";", intStart)
-      Else
-         intEnd = pConnectionString.Length()
-      End If
-
-      Return pConnectionString.Substring(intStart, intEnd - intStart)
+      ' For "...;Initial Catalog=Sales;..." the result is "Sales". Every keyword and casing that
+      ' SqlClient accepts for the database name is recognised.
+      Return New SqlConnectionStringBuilder(pConnectionString).InitialCatalog
 
    End Function
 
@@ -810,7 +803,9 @@ Public Class Database
          objCMD = New SqlClient.SqlCommand
          ' The catalog is switched to Master because the target database may be the one that
          ' cannot be opened.
-         pConnectionString = pConnectionString.Replace("Initial Catalog=" & strDBName, "Initial Catalog=Master")
+         Dim objBuilder As New SqlConnectionStringBuilder(pConnectionString)
+         objBuilder.InitialCatalog = "Master"
+         pConnectionString = objBuilder.ConnectionString
          objConn.ConnectionString = pConnectionString
          objConn.Open()
 
@@ -828,6 +823,8 @@ Public Class Database
          End If
       Catch ex As Exception
          Return True
+      Finally
+         objConn.Dispose()
       End Try
    End Function
 
@@ -850,7 +847,7 @@ Public Class Database
             If blnFileExists = False Then
                srwLog.WriteLine("Date and Time   " & vbTab & "Error Number" & vbTab & vbTab & "Error Code" & vbTab & "SQL Command" & vbTab & "Error Text")
             End If
-            srwLog.WriteLine(DateTime.Now.ToString("yyyy-MM-dd hh:mm") & vbTab & pErrorNumber.ToString() & vbTab & pErrorCode.ToString & vbTab & mobjCommand.CommandText & vbTab & pErrorText)
+            srwLog.WriteLine(DateTime.Now.ToString("yyyy-MM-dd HH:mm") & vbTab & pErrorNumber.ToString() & vbTab & pErrorCode.ToString & vbTab & mobjCommand.CommandText & vbTab & pErrorText)
 
             srwLog.Close()
 
@@ -913,6 +910,8 @@ Public Class Database
          End If
       Catch ex As Exception
          Return False
+      Finally
+         objConn.Dispose()
       End Try
    End Function
 
