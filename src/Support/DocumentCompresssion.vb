@@ -9,7 +9,7 @@ Public Class DocumentCompresssion
     Public Shared AppPath As String = String.Empty
 
     Public Shared Function DecompressStream(ByVal data As Byte()) As Byte()
-        Dim tempstream As String = AppPath & "tempstream_data.bin"
+        Dim tempstream As String = AppPath & Guid.NewGuid().ToString("N") & "_tempstream_data.bin"
 
         Try
             Dim decompressArr As Byte() = New Byte(-1) {}
@@ -88,7 +88,7 @@ Public Class DocumentCompresssion
     End Sub
 
     Public Shared Function CompressStream(ByVal fileName As String) As Byte()
-        Dim tempstream As String = AppPath & "tempstream_data.bin"
+        Dim tempstream As String = AppPath & Guid.NewGuid().ToString("N") & "_tempstream_data.bin"
 
         Try
             Dim decompressArr As Byte() = New Byte(-1) {}
