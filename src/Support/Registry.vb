@@ -12,6 +12,7 @@ Public Class Registry
             GetRegistryKey = ""
         Else
             GetRegistryKey = RegKey.GetValue(tstrRegName)
+            RegKey.Close()
         End If
     End Function
 
@@ -20,6 +21,7 @@ Public Class Registry
 
         RegKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(tstrRegKey)
         RegKey.SetValue(tstrRegName, tstrRegValue)
+        RegKey.Close()
     End Sub
 
     Public Sub SetRegistryKey(ByVal regKey As String, ByVal regName As String, ByVal regValue As Object, ByVal registryValueKind As RegistryValueKind)
@@ -30,6 +32,7 @@ Public Class Registry
                 regValue = Convert.ToInt32(regValue.ToString, 16) 'hex
         End Select
         subKey.SetValue(regName, regValue, registryValueKind)
+        subKey.Close()
     End Sub
 
 End Class
