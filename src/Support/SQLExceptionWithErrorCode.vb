@@ -19,7 +19,7 @@ Public Class SQLExceptionWithErrorCode
     ''' <param name="SqlException"></param>
     ''' <remarks></remarks>
     Public Sub New(ErrorMessage As String, SqlException As SqlException)
-        MyBase.New(ErrorMessage, SqlException.InnerException)
+        MyBase.New(ErrorMessage, SqlException)
 
         If SqlException.Message.EndsWith("]") Then
             If SqlException.Message.Contains(" ~[") Then
