@@ -103,6 +103,7 @@ Public Class Language
 		lobjDatabase.Execute(Database.ResultType.Scalar, False, True)
 		lobjXmlDocument = Nothing
 		lobjDatabase = Nothing
+		Import = True
 	End Function
 
     Public Sub ExportLanguageFile(ByVal pintLanguageID As Integer, ByVal pstrExportFile As String, ByVal pblnExportTranslatedStringsOnly As Boolean)
