@@ -277,7 +277,7 @@ Public Class SystemSettingsTests
         Assert.Equal({"WorkStation", "WorkStationCalendar", "Calendar"}, names(cal.GetParentWithCalendars(workStationID:=3)).Take(3))
         Assert.Equal({"Location", "Facility", "FacilityCalendar"}, names(cal.GetParentWithCalendars(workStationID:=3)).Skip(12))
         Assert.Equal("3", StandIn.Sent("p_obj_planningcalendar_get_calendar_aggregate")("@WorkStationID"))
-        Assert.Equal({"Employee", "Facility"}, {names(cal.GetParentWithCalendars(employeeID:=7))(0), names(cal.GetParentWithCalendars(employeeID:=7))(12)})
+        Assert.Equal({"Employee", "Location"}, {names(cal.GetParentWithCalendars(employeeID:=7))(0), names(cal.GetParentWithCalendars(employeeID:=7))(12)})
 
         Assert.Equal("PlanningWorkWeek", cal.GetCalendarWorkingWeeks(1).Tables(0).TableName)
         Assert.Equal({"PlanningWorkWeek", "PlanningWorkWeek_Meta", "PlanningTimePeriod", "PlanningTimePeriod_Meta", "PlanningWorkingTime", "PlanningWorkingTime_Meta"},

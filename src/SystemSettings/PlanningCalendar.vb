@@ -539,8 +539,9 @@ Namespace SystemSettings
             If employeeID > 0 Then
                 lds_tmp.Tables(0).TableName = "Employee"
                 lds_tmp.Tables(1).TableName = "EmployeeCalendar"
-                lds_tmp.Tables(12).TableName = "Facility"
-                lds_tmp.Tables(13).TableName = "FacilityCalendar"
+                lds_tmp.Tables(12).TableName = "Location"
+                lds_tmp.Tables(13).TableName = "Facility"
+                lds_tmp.Tables(14).TableName = "FacilityCalendar"
             End If
             ' Tables 2 to 11 are renamed for every kind of owner, so the procedure must keep this
             ' order for all of them.
