@@ -304,13 +304,13 @@ Public Class SystemSettingsTests
     End Sub
 
     <Fact>
-    Public Sub SET9_CopyTemplateRules_SendsCleanCopyAndSwallowsFailure()
+    Public Sub SET9_CopyTemplateRules_SendsCleanCopyAndReportsFailure()
         StandIn.Reset()
         Dim templates As New SystemSettings.ProductionTemplate(Who, StandIn.Url)
         templates.CopyRulesToVM(True)
         Assert.Equal("1", StandIn.Sent("p_sup_VMCopyTemplateRules")("@CleanCopy"))
         StandIn.Load(StandIn.MakeTable("stub_errors", "Procedure,Message", {"p_sup_VMCopyTemplateRules", "no VM"}))
-        templates.CopyRulesToVM(False)
+        Assert.Equal("no VM", Assert.ThrowsAny(Of Exception)(Sub() templates.CopyRulesToVM(False)).Message)
         Assert.Equal("0", StandIn.Sent("p_sup_VMCopyTemplateRules")("@CleanCopy"))
     End Sub
 

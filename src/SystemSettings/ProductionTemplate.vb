@@ -39,6 +39,7 @@ Public Class ProductionTemplate
             lobjDatabase.Add("@CleanCopy", CleanCopy)
             lobjDatabase.Execute(Database.ResultType.Scalar, False, True)
         Catch tobjError As Exception
+            Throw
 
         End Try
     End Sub
