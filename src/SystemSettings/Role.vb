@@ -26,7 +26,7 @@ Public Class Role
 		TableAlias3 = "RoleObject"
 		TableAlias4 = "RoleObjectAction"
 		TableAlias5 = "RoleReport"
-        TableAliasSearch = "Language"
+        TableAliasSearch = "Role"
         StoredProcInsert = "p_obj_role_insert"
         StoredProcUpdate = "p_obj_role_update"
         StoredProcDelete = "p_obj_role_delete"
