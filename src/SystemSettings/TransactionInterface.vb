@@ -391,7 +391,6 @@ Namespace SystemSettings
         Public Sub SaveTransactionImport(ByVal pDataSet As DataSet, ByVal pTransactionImportType As Integer, ByVal pReferenceID As Integer, ByVal pReferenceName As String, ByVal pReferenceID2 As Integer, ByVal pFileName As String)
             ' Create instance of Database class.
             Dim lobjDatabase As New Database("p_obj_transactionimport_insert", ConnectString)
-            Dim dsTransactionImport As DataSet
 
             ' Add parameters.
 
@@ -406,7 +405,7 @@ Namespace SystemSettings
                 If pReferenceID2 > 0 Then .Add("@ReferenceID2", pReferenceID2)
                 .Add("@FileName", pFileName)
                 .Add("@File", pDataSet.GetXml)
-                dsTransactionImport = CType(.Execute(Database.ResultType.Scalar), DataSet)
+                .Execute(Database.ResultType.Scalar)
             End With
         End Sub
 
