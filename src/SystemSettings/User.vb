@@ -495,7 +495,7 @@ Namespace SystemSettings
                     '
                     ' OpenFileStream
                     '
-                    Dim FileStream As New IO.FileStream(pStrAttachment, IO.FileMode.Open, IO.FileAccess.Read)
+                    Using FileStream As New IO.FileStream(pStrAttachment, IO.FileMode.Open, IO.FileAccess.Read)
 
                     '
                     ' Define byte Array 
@@ -521,6 +521,7 @@ Namespace SystemSettings
                     ' Close file stream
                     '
                     FileStream.Close()
+                    End Using
 
                 End If
 
