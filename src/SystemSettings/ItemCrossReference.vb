@@ -80,6 +80,8 @@ Namespace SystemSettings
 			Catch ljerFileLoad As Exception
 				' Any load failure, including a missing file, surfaces as this one message.
 				Throw New Exception("Invalid file format")
+			Finally
+				If lobjXmlReader IsNot Nothing Then lobjXmlReader.Close()
 			End Try
 
 			Try
@@ -138,6 +140,7 @@ Namespace SystemSettings
 					' Skipped nodes advance the index too, so each node is visited once.
 					lintTotalItemsProcessed += 1
 				End While
+				Import = True
 			Catch ex As Exception
 				MsgBox(ex.Message)
 			Finally
