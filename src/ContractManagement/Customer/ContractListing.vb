@@ -73,16 +73,23 @@ Public Class ContractListing
 
         Public Overrides Function GetUserFieldData(ByVal pIntID As Integer) As DataSet
 
-            ' TableAlias1 is not set back here, so it remains CustomerListing after this call.
             TableAlias1 = "CustomerListing"
-            Return MyBase.GetUserFieldData(pIntID)
+            Try
+                Return MyBase.GetUserFieldData(pIntID)
+            Finally
+                TableAlias1 = "ContractListing"
+            End Try
 
         End Function
 
         Public Overrides Function GetUserFields() As System.Data.DataSet
 
             TableAlias1 = "CustomerListing"
-            Return MyBase.GetUserFields
+            Try
+                Return MyBase.GetUserFields
+            Finally
+                TableAlias1 = "ContractListing"
+            End Try
 
         End Function
 
