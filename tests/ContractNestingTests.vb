@@ -169,7 +169,7 @@ Partial Public Class ContractTests
     Public Sub NestingWizards_BadInventoryListFailsBeforeTheCall()
         StandIn.Reset()
         Dim prelim As New ContractManagement.Preliminary.ContractNesting("tester", StandIn.Url)
-        Assert.ThrowsAny(Of InvalidCastException)(Function() prelim.GetPrelimWizard(Ds(T("S", "A", {1})), "3", 5, 2, 1, True, False, True, T("F", "A", {1}), 2, "3,,7", 1, 2, 3, 4, 5, 6, True, 8, False, True))
+        Assert.ThrowsAny(Of InvalidCastException)(Function() prelim.GetPrelimWizard(Ds(T("S", "A", {1})), "3", 5, 2, 1, True, False, True, T("F", "A", {1}), 2, "3,x,7", 1, 2, 3, 4, 5, 6, True, 8, False, True))
         Assert.Empty(StandIn.Procedures())
     End Sub
 

@@ -125,11 +125,11 @@ Public Class ContractNesting
         Dim invDs As New DataSet
         Dim invDr As DataRow
 
-        ' InventoryLookup must be a comma-separated list of integers. An empty string or a blank
-        ' entry makes CInt throw.
+        ' InventoryLookup must be a comma-separated list of integers. Empty entries are skipped,
+        ' so an empty string gives no rows; a blank entry makes CInt throw.
         invDs.Tables.Add("InventoryLocations")
         invDs.Tables("InventoryLocations").Columns.Add("InventoryLocationID", GetType(Integer))
-        For Each invloc As String In InventoryLookup.Split(","c)
+        For Each invloc As String In InventoryLookup.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
             invDr = invDs.Tables("InventoryLocations").NewRow
             invDr("InventoryLocationID") = CInt(invloc)
             invDs.Tables("InventoryLocations").Rows.Add(invDr)

@@ -238,7 +238,7 @@ Public Class Estimate
         oInventoryLocs.Tables.Add("InventoryLocations")
         oInventoryLocs.Tables("InventoryLocations").Columns.Add("InventoryLocationID", GetType(Integer))
         'Prepare inventory locations input
-        For Each strInventoryLoc In InventoryLookup.Split(",")
+        For Each strInventoryLoc In InventoryLookup.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
             oRow = oInventoryLocs.Tables("InventoryLocations").NewRow
             oRow("InventoryLocationID") = CType(strInventoryLoc, Integer)
             oInventoryLocs.Tables("InventoryLocations").Rows.Add(oRow)

@@ -59,8 +59,9 @@ Namespace ContractManagement.Customer
             RtnDS.Tables("InventoryLocations").Columns.Add("InventoryLocationID", GetType(Integer))
 
             ' InventoryLookup must be a comma-separated list of integers, such as "3,7" giving two
-            ' rows. An empty string or a non-numeric entry makes CInt throw.
-            arr = InventoryLookup.Split(",")
+            ' rows. Empty entries are skipped, so an empty string gives no rows; a non-numeric entry
+            ' makes CInt throw.
+            arr = InventoryLookup.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
             For Each str In arr
                 dr = RtnDS.Tables("InventoryLocations").NewRow
                 dr("InventoryLocationID") = CInt(str)

@@ -110,9 +110,9 @@ Public Class ContractNesting
         ds.Tables("InventoryLocations").Columns.Add("InventoryLocationID", GetType(System.Int32))
 
         ' InventoryLookup must be a comma-separated list of integers; for example, "3,7" gives two
-        ' rows, 3 and 7. An empty string or an empty entry such as "3,,7" fails in CInt, and
-        ' Nothing fails in Split. Duplicates are added as separate rows.
-        Dim saInventoryLocations As String() = InventoryLookup.Split(","c)
+        ' rows, 3 and 7. Empty entries are skipped, so an empty string gives no rows, and Nothing
+        ' fails in Split. Duplicates are added as separate rows.
+        Dim saInventoryLocations As String() = InventoryLookup.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
         For Each sLocationID In saInventoryLocations
             dr = ds.Tables("InventoryLocations").NewRow
             dr("InventoryLocationID") = CInt(sLocationID)
