@@ -264,6 +264,9 @@ Namespace Base
                 objDB.Add("@UserName", UserName)
                 objDB.Add("@XML", tobjDataSet.GetXml)
                 objDB.Execute(Database.ResultType.Scalar, False, True)
+                If tobjDataSet.Tables(0).Columns.Contains("Notes") AndAlso tobjDataSet.Tables(0).Rows.Count > 0 Then
+                    tobjDataSet.Tables(0).Rows(0).Item("Notes") = tobjDataSet.Tables(0).Rows(0).Item("Notes").ToString().Replace("|~", "")
+                End If
             Catch ex As Exception
                 ' On failure the markers are stripped so that a retry does not wrap the note
                 ' twice. Replace removes every "|~", including any that were already in the text.
