@@ -46,6 +46,7 @@ Partial Public Class ContractTests
         Assert.Equal("1", Sent(D & "cadlisting_revised_items_revise")("@PersistCrossReferences"))
         listing.GetUserFields()
         Assert.Equal("ContractDetailedListing", Sent("p_obj_userfield_get")("@SystemObjectName"))
+        Assert.Equal("ContractListingObject", listing.GetDrawings(3).DataSetName)
     End Sub
 
     ' CON-18 rule: the mark load sends only ignored rows outside the ignored categories, pruned to
@@ -237,8 +238,8 @@ Partial Public Class ContractTests
         Assert.Equal("3", Sent("p_obj_contract_sequencelott_updateex")("@ContractListingID"))
     End Sub
 
-    ' CON-21 rule: a mark item's note goes wrapped with the unit flag; a failed update takes the
-    ' markers off again.
+    ' CON-21 rule: a mark item's note goes wrapped with the unit flag; the markers come off again
+    ' after the update, failed or not.
     <Fact>
     Public Sub MarkItems_FailedUpdateTakesTheNoteMarkersOff()
         StandIn.Reset()
@@ -249,6 +250,7 @@ Partial Public Class ContractTests
         Assert.Contains("<Notes>|~cut short|~</Notes>", args("@XML"))
         Assert.DoesNotContain("_Meta", args("@XML"))
         Assert.Equal("0", args("@RecalculateUnits"))
+        Assert.Equal("cut short", data.Tables(0).Rows(0)("Notes"))
         StandIn.Load(T("stub_errors", "Procedure,Message", {D & "markitem_update", "locked"}))
         data.Tables(0).Rows(0)("Notes") = "again"
         Assert.Throws(Of Exception)(Sub() item.Update(data))

@@ -147,6 +147,8 @@ Partial Public Class ContractTests
         args = Sent(N & "getdetailedwizard")
         Assert.Equal({"2", "1", "0", "4", "1"}, Pick(args, "@MaterialSource", "@PrelimAllocations", "@DisplayInstance", "@ProductionWorkstationID", "@TheoreticalOffcuts"))
         Assert.Contains("<InventoryLocationID>7</InventoryLocationID>", args("@InventoryLocations"))
+        detailed.GetDetailedWizard(source, "3,4", 5, 2, True, 1, True, False, True, True, facilities, 2, "", 1, 2, 3, 4, 5, 6, 4, False, 8, True, False)
+        Assert.DoesNotContain("<InventoryLocationID>", Sent(N & "getdetailedwizard")("@InventoryLocations"))
         Assert.Equal("Cutting Plans", detailed.GetDetailedWizard_Old(source, 3, True, False, True, False, True, True, 0).Tables(8).TableName)
         Assert.False(Sent(N & "getdetailedwizard").ContainsKey("@BatchID"))
         detailed.AllocateandOrder(4, source, False, True, False)

@@ -13,7 +13,10 @@ Public Class DatabaseTests
         db.Add("@s", "ab[c")
         db.AddVarchar("@v", "xyz")
         db.Add("@i", 42)
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
         db.Add("@d", 2.5)
+        Threading.Thread.CurrentThread.CurrentCulture = culture
         db.Add("@b", True)
         db.Add("@t", New DateTime(2026, 12, 15, 8, 30, 0))
         db.Add("@g", New Guid("0f8fad5b-d9cb-469f-a165-70867728950e"))

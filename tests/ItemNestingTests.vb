@@ -90,6 +90,9 @@ Partial Public Class ItemTests
         Dim again = nesting.GetByID(3)
         Assert.Equal("8", StandIn.Sent("p_obj_Nesting_getbyid")("@ProductionWorkStationID"))
         Assert.Equal({5.0, 20.0}, {again.Tables(0).Rows(0)("SawBladeThick"), again.Tables(0).Rows(0)("GripEndZone")})
+        options.Tables(0).Rows(0)("SawBladeThick") = 6.0
+        nesting.Update(options)
+        Assert.Equal(6.0, nesting.GetByID(3).Tables(0).Rows(0)("SawBladeThick"))
 
         nesting.Delete(3)
         Assert.Equal("3", StandIn.Sent("p_obj_contractnesting_deletebyid")("@id"))

@@ -269,7 +269,7 @@ Partial Public Class ItemTests
 
         Dim file = ImportFile("<ItemSupplierUnitPrices><P>1</P></ItemSupplierUnitPrices>", "<ItemSupplierUnitPrices><P>2</P></ItemSupplierUnitPrices>",
                               "<ItemCustomerPrices><P>3</P></ItemCustomerPrices>", "<ItemSupplierLengths><P>4</P></ItemSupplierLengths>", "<Item><P>5</P></Item>")
-        items.ImportUnitPrices(file, 5)
+        Assert.Equal("True", items.ImportUnitPrices(file, 5))
         Assert.Equal("<Import><ItemSupplierUnitPrices><P>1</P></ItemSupplierUnitPrices><ItemSupplierUnitPrices><P>2</P></ItemSupplierUnitPrices></Import>", StandIn.Sent("p_obj_item_import_unitprices")("@XML"))
         items.ImportCustomerPrices(file)
         Assert.Equal("<Import><ItemCustomerPrices><P>3</P></ItemCustomerPrices></Import>", StandIn.Sent("p_obj_item_import_customerprices")("@XML"))

@@ -200,6 +200,7 @@ Public Class SystemSettingsInterfaceTests
         StandIn.Reset()
         Dim link As New SystemSettings.TransactionInterface(Who, StandIn.Url)
         Dim file = Data(StandIn.MakeTable("PurchaseOrder", "Reference", {"PO1001"}))
+        StandIn.Load(StandIn.MakeTable("p_obj_transactionimport_insert", "TransactionImportID", {7}))
         link.SaveTransactionImport(file, 6, 0, "PO1001", 0, "po.csv")
         Dim sent = StandIn.Sent("p_obj_transactionimport_insert")
         Assert.Equal({"@UserName", "@ImportTypeID", "@ReferenceName", "@FileName", "@File"}, sent.Keys)
