@@ -277,7 +277,7 @@ Public Class SystemSettingsTests
         Assert.Equal({"WorkStation", "WorkStationCalendar", "Calendar"}, names(cal.GetParentWithCalendars(workStationID:=3)).Take(3))
         Assert.Equal({"Location", "Facility", "FacilityCalendar"}, names(cal.GetParentWithCalendars(workStationID:=3)).Skip(12))
         Assert.Equal("3", StandIn.Sent("p_obj_planningcalendar_get_calendar_aggregate")("@WorkStationID"))
-        Assert.Equal({"Employee", "Facility"}, {names(cal.GetParentWithCalendars(employeeID:=7))(0), names(cal.GetParentWithCalendars(employeeID:=7))(12)})
+        Assert.Equal({"Employee", "Location"}, {names(cal.GetParentWithCalendars(employeeID:=7))(0), names(cal.GetParentWithCalendars(employeeID:=7))(12)})
 
         Assert.Equal("PlanningWorkWeek", cal.GetCalendarWorkingWeeks(1).Tables(0).TableName)
         Assert.Equal({"PlanningWorkWeek", "PlanningWorkWeek_Meta", "PlanningTimePeriod", "PlanningTimePeriod_Meta", "PlanningWorkingTime", "PlanningWorkingTime_Meta"},
@@ -304,13 +304,13 @@ Public Class SystemSettingsTests
     End Sub
 
     <Fact>
-    Public Sub SET9_CopyTemplateRules_SendsCleanCopyAndSwallowsFailure()
+    Public Sub SET9_CopyTemplateRules_SendsCleanCopyAndReportsFailure()
         StandIn.Reset()
         Dim templates As New SystemSettings.ProductionTemplate(Who, StandIn.Url)
         templates.CopyRulesToVM(True)
         Assert.Equal("1", StandIn.Sent("p_sup_VMCopyTemplateRules")("@CleanCopy"))
         StandIn.Load(StandIn.MakeTable("stub_errors", "Procedure,Message", {"p_sup_VMCopyTemplateRules", "no VM"}))
-        templates.CopyRulesToVM(False)
+        Assert.Equal("no VM", Assert.ThrowsAny(Of Exception)(Sub() templates.CopyRulesToVM(False)).Message)
         Assert.Equal("0", StandIn.Sent("p_sup_VMCopyTemplateRules")("@CleanCopy"))
     End Sub
 

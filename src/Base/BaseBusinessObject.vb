@@ -264,6 +264,9 @@ Namespace Base
                 objDB.Add("@UserName", UserName)
                 objDB.Add("@XML", tobjDataSet.GetXml)
                 objDB.Execute(Database.ResultType.Scalar, False, True)
+                If tobjDataSet.Tables(0).Columns.Contains("Notes") AndAlso tobjDataSet.Tables(0).Rows.Count > 0 Then
+                    tobjDataSet.Tables(0).Rows(0).Item("Notes") = tobjDataSet.Tables(0).Rows(0).Item("Notes").ToString().Replace("|~", "")
+                End If
             Catch ex As Exception
                 ' On failure the markers are stripped so that a retry does not wrap the note
                 ' twice. Replace removes every "|~", including any that were already in the text.
@@ -378,7 +381,8 @@ Namespace Base
         ''' <summary>
         ''' Sends the file's records to StoredProcImport in batches of pBatchSize. pBatchSize must
         ''' be 1 or more: below that the inner For adds nothing, iCount never advances and the While
-        ''' never ends. Progress and results reach the caller only through the three events.
+        ''' never ends. Progress and results reach the caller through the three events; the
+        ''' function returns True once every batch has been sent.
         ''' </summary>
         Public Overridable Function Import(ByVal pXMLFileName As String, Optional ByVal pBatchSize As Integer = 1, Optional ByVal tarrParameters() As Object = Nothing) As Boolean
             Dim objDB As Database
@@ -417,6 +421,8 @@ Namespace Base
                 xmlDoc.Load(sr)
             Catch ex As Exception
                 Throw New Exception("Invalid file format")
+            Finally
+                If sr IsNot Nothing Then sr.Close()
             End Try
 
             iTotalRecord = 0
@@ -516,6 +522,7 @@ Namespace Base
                         ds = Nothing
                     End If
                 End While
+                Import = True
 
             Catch ex As Exception
                 ' Exceptions raised during the batches are shown to the user and not rethrown; the
