@@ -308,7 +308,7 @@ Public Class PurchaseOrder
                 If tobjDataSet.Tables(0).Columns.Contains("Notes") AndAlso tobjDataSet.Tables(0).Rows.Count > 0 Then
                     ' The markers are stripped before rethrowing, so a retry with the same DataSet
                     ' does not wrap Notes twice. Replace also removes any |~ the text itself held.
-                    tobjDataSet.Tables(0).Rows(0)("Notes") = CType(tobjDataSet.Tables(0).Rows(0)("Notes").ToString.Replace("|~", ""), String)
+                    tobjDataSet.Tables(0).Rows(0)("Notes") = tobjDataSet.Tables(0).Rows(0)("Notes").ToString.Replace("|~", "")
                 End If
                 Throw
             End Try
