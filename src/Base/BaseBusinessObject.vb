@@ -252,7 +252,7 @@ Namespace Base
                 Throw New Exception("This object does not support update functionality")
             End If
 
-            ' Wrapped here, before the Try, so the Catch below can undo it.
+            ' Wrapped here, before the Try, so the Finally below can undo it.
             If tobjDataSet.Tables(0).Columns.Contains("Notes") AndAlso tobjDataSet.Tables(0).Rows.Count > 0 Then
                 tobjDataSet.Tables(0).Rows(0).Item("Notes") = "|~" & tobjDataSet.Tables(0).Rows(0).Item("Notes") & "|~"
             End If
@@ -264,17 +264,14 @@ Namespace Base
                 objDB.Add("@UserName", UserName)
                 objDB.Add("@XML", tobjDataSet.GetXml)
                 objDB.Execute(Database.ResultType.Scalar, False, True)
-                If tobjDataSet.Tables(0).Columns.Contains("Notes") AndAlso tobjDataSet.Tables(0).Rows.Count > 0 Then
-                    tobjDataSet.Tables(0).Rows(0).Item("Notes") = tobjDataSet.Tables(0).Rows(0).Item("Notes").ToString().Replace("|~", "")
-                End If
             Catch ex As Exception
-                ' On failure the markers are stripped so that a retry does not wrap the note
+                Throw ex
+            Finally
+                ' Saved or not, the markers are stripped so that a later save does not wrap the note
                 ' twice. Replace removes every "|~", including any that were already in the text.
                 If tobjDataSet.Tables(0).Columns.Contains("Notes") AndAlso tobjDataSet.Tables(0).Rows.Count > 0 Then
                     tobjDataSet.Tables(0).Rows(0).Item("Notes") = tobjDataSet.Tables(0).Rows(0).Item("Notes").ToString().Replace("|~", "")
                 End If
-
-                Throw ex
             End Try
 
         End Sub

@@ -79,16 +79,14 @@ Namespace Item
                 db.Add("@XML", tobjDataSet.GetXml)
                 db.Add("@TransactionDescription", strDescription)
                 db.Execute(Database.ResultType.Scalar, False, True)
-                If tobjDataSet.Tables(0).Columns.Contains("Notes") AndAlso tobjDataSet.Tables(0).Rows.Count > 0 Then
-                    tobjDataSet.Tables(0).Rows(0).Item("Notes") = tobjDataSet.Tables(0).Rows(0).Item("Notes").ToString().Replace("|~", "")
-                End If
             Catch ex As Exception
+                Throw ex
+            Finally
                 If tobjDataSet.Tables(0).Columns.Contains("Notes") AndAlso tobjDataSet.Tables(0).Rows.Count > 0 Then
                     ' Replace removes every |~ in the text, including any that were there before
                     ' wrapping.
                     tobjDataSet.Tables(0).Rows(0).Item("Notes") = tobjDataSet.Tables(0).Rows(0).Item("Notes").ToString().Replace("|~", "")
                 End If
-                Throw ex
             End Try
 
         End Sub

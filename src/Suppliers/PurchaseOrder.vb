@@ -299,18 +299,14 @@ Public Class PurchaseOrder
                 End If
 
                 Call spec.Execute(VelveTra.Support.Database.ResultType.Scalar, False, True)
-                If tobjDataSet.Tables(0).Columns.Contains("Notes") AndAlso tobjDataSet.Tables(0).Rows.Count > 0 Then
-                    tobjDataSet.Tables(0).Rows(0)("Notes") = tobjDataSet.Tables(0).Rows(0)("Notes").ToString.Replace("|~", "")
-                End If
 
-            Catch e As System.Exception
+            Finally
                 'Remove the notes markers again
                 If tobjDataSet.Tables(0).Columns.Contains("Notes") AndAlso tobjDataSet.Tables(0).Rows.Count > 0 Then
-                    ' The markers are stripped before rethrowing, so a retry with the same DataSet
+                    ' Saved or not, the markers are stripped, so a later save with the same DataSet
                     ' does not wrap Notes twice. Replace also removes any |~ the text itself held.
                     tobjDataSet.Tables(0).Rows(0)("Notes") = tobjDataSet.Tables(0).Rows(0)("Notes").ToString.Replace("|~", "")
                 End If
-                Throw
             End Try
         End If
 

@@ -424,18 +424,14 @@ Namespace ContractManagement.Detailed
                 objDatabase.Add("@RecalculateUnits", m_RecalculateUnits)
                 objDatabase.Execute(Database.ResultType.Scalar, False, True)
 
-                ' Once saved, the markers are removed so the caller's dataset holds plain notes.
-                If tobjDataSet.Tables(0).Columns.Contains("Notes") AndAlso tobjDataSet.Tables(0).Rows.Count > 0 Then
-                    tobjDataSet.Tables(0).Rows(0).Item("Notes") = tobjDataSet.Tables(0).Rows(0).Item("Notes").ToString.Replace("|~", "")
-                End If
-
             Catch ex As Exception
-                ' On failure the markers are removed again. This leaves the caller's dataset with
-                ' plain notes, so a retry does not wrap them twice ("|~|~abc|~|~").
+                Throw ex
+            Finally
+                ' Saved or not, the markers are removed again. This leaves the caller's dataset with
+                ' plain notes, so a later save does not wrap them twice ("|~|~abc|~|~").
                 If tobjDataSet.Tables(0).Columns.Contains("Notes") AndAlso tobjDataSet.Tables(0).Rows.Count > 0 Then
                     tobjDataSet.Tables(0).Rows(0).Item("Notes") = tobjDataSet.Tables(0).Rows(0).Item("Notes").ToString.Replace("|~", "")
                 End If
-                Throw ex
             End Try
         End Sub
 
