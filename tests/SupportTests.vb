@@ -14,6 +14,15 @@ Public Class SupportTests
         data.Tables.Add(StandIn.MakeTable("Item", "ItemID,Name", {1, "UB 203"}, {2, "PFC 100"}))
         Dim back = Compression.DeCompressToDataSet(Compression.Compress(data))
         Assert.Equal("PFC 100", back.Tables("Item").Rows(1)("Name"))
+
+        ' A payload that holds anything but a DataSet is refused before its objects are made.
+        Dim other As New MemoryStream()
+        Call New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(other, New List(Of String) From {"UB 203"})
+        Dim deflated As New MemoryStream()
+        Using stream As New System.IO.Compression.DeflateStream(deflated, System.IO.Compression.CompressionMode.Compress)
+            stream.Write(other.ToArray(), 0, CInt(other.Length))
+        End Using
+        Assert.Throws(Of System.Runtime.Serialization.SerializationException)(Function() Compression.DeCompressToDataSet(deflated.ToArray()))
     End Sub
 
     <Fact>

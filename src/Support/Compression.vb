@@ -158,7 +158,7 @@ Public Class Compression
 
         'Re-Constuct the data set and re-seralize the dataset
         pmsMemoryStream = New MemoryStream(pbytRet)
-        pobjFormatter = New BinaryFormatter()
+        pobjFormatter = New BinaryFormatter() With {.Binder = New DataSetBinder()}
         pmsMemoryStream.Seek(0, SeekOrigin.Begin)
         pdsData.RemotingFormat = SerializationFormat.Binary
         pdsData = pobjFormatter.Deserialize(pmsMemoryStream, Nothing)
@@ -166,6 +166,24 @@ Public Class Compression
         Return pdsData
 
     End Function
+
+    ''' <summary>
+    ''' Lets the formatter read back only the types that a DataSet's binary form holds; any other
+    ''' type in the payload fails with a SerializationException before it is created.
+    ''' </summary>
+    Private Class DataSetBinder
+        Inherits System.Runtime.Serialization.SerializationBinder
+
+        Private Shared ReadOnly Allowed As Dictionary(Of String, Type) = New Type() {
+            GetType(DataSet), GetType(DataTable), GetType(PropertyCollection), GetType(SerializationFormat), GetType(SchemaSerializationMode),
+            GetType(Version), GetType(ArrayList), GetType(BitArray), GetType(Hashtable), GetType(Guid), GetType(DateTimeOffset), GetType(TimeSpan), GetType(DBNull)
+        }.ToDictionary(Function(t) t.FullName)
+
+        Public Overrides Function BindToType(assemblyName As String, typeName As String) As Type
+            If Not Allowed.ContainsKey(typeName) Then Throw New System.Runtime.Serialization.SerializationException("Unexpected type " & typeName & " in a compressed DataSet")
+            Return Allowed(typeName)
+        End Function
+    End Class
 
 End Class
 End Namespace
