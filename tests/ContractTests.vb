@@ -331,6 +331,7 @@ Partial Public Class ContractTests
         budget.AddCostCodes(5, 2, codes)
         Assert.Equal("CostCodes", codes.Tables(0).TableName)
         Assert.Contains("<CostCodes>", Sent(B & "add_costcodes")("@XML"))
+        Assert.Equal("2", Sent(B & "add_costcodes")("@BreakdownOverPeriod"))
     End Sub
 
     ' CON-11

@@ -77,6 +77,7 @@ Public Class ContractBudget
         Dim Database As New Database("p_obj_contractbudget_add_costcodes", ConnectString, True, False, True)
         Database.Add("@username", UserName)
         Database.Add("@ContractBudgetID", pintContractBudgetID)
+        Database.Add("@BreakdownOverPeriod", pintCostCodeBreakdown)
         Database.Add("@XML", pobjDataSet.GetXml())
         Database.Execute(Database.ResultType.Scalar, False, True)
     End Sub
