@@ -332,9 +332,9 @@ Partial Public Class EstimatingTests
                      StandIn.MakeTable("p_obj_estimateassemblyitemfitting_save_as_new", "ID", {43}),
                      StandIn.MakeTable("p_obj_estimateassemblyitem_get_extras", "ExtraID", {1}), StandIn.MakeTable("p_obj_estimateassemblyitem_get_extras_2", "ColumnName", {"Rate"}),
                      StandIn.MakeTable("p_obj_estimateassemblyitem_get_fittings", "FittingID", {1}), StandIn.MakeTable("p_obj_estimateassemblyitem_get_fittings_2", "ColumnName", {"Qty"}))
-        Dim items = assembly.GetEstimateAssemblyItems(9)
+        Dim items = assembly.GetEstimateAssemblyItems(40000)
         Assert.Equal("EstimateAssemblyItem|2", items.Tables(0).TableName & "|" & items.Tables(0).Rows.Count)
-        Assert.Equal("9", StandIn.Sent("p_obj_estimateassembly_get_estimateassemblyitems")("@id"))
+        Assert.Equal("40000", StandIn.Sent("p_obj_estimateassembly_get_estimateassemblyitems")("@id"))
         Dim copy = Data("EstimateAssembly", "EstimateAssemblyID,Name", {9, "Truss"})
         Assert.Equal({41, 42, 43}, {assembly.SaveAsNew(copy), item.SaveAsNew(copy), fitting.SaveAsNew(copy)})
         Assert.Contains("<Name>Truss</Name>", StandIn.Sent("p_obj_estimateassemblyitemfitting_save_as_new")("@XML"))

@@ -367,8 +367,8 @@ Public Class SystemSettingsInterfaceTests
         StandIn.Reset()
         StandIn.Load(StandIn.MakeTable("p_obj_usermyreport_existid", "Found", {" 1 "}))
         Dim mine As New SystemSettings.UserMyReport(Who, StandIn.Url)
-        mine.AddReport(12, SystemSettings.UserMyReport.enuReportType.User)
-        Assert.Equal({"12", "2"}, {StandIn.Sent("p_obj_usermyreport_add")("@ID"), StandIn.Sent("p_obj_usermyreport_add")("@ReportType")})
+        mine.AddReport(40012, SystemSettings.UserMyReport.enuReportType.User)
+        Assert.Equal({"40012", "2"}, {StandIn.Sent("p_obj_usermyreport_add")("@ID"), StandIn.Sent("p_obj_usermyreport_add")("@ReportType")})
         Assert.True(mine.ReportExists(12))
         Assert.Equal("1", StandIn.Sent("p_obj_usermyreport_existid")("@ReportType"))
         Dim before = StandIn.Procedures().Count

@@ -44,7 +44,7 @@ Namespace Estimating
     ''' in the intranet database</param>
     ''' <returns>A dataset containing the EstimateAssemblyItem</returns>
     ''' --------------------------------------------------------------------------------
-    Public Function GetEstimateAssemblyItems(ByVal pintEstimateAssemblyID As Short) As DataSet
+    Public Function GetEstimateAssemblyItems(ByVal pintEstimateAssemblyID As Integer) As DataSet
 
       Dim dstData As DataSet
       Dim datDatabase As New Database(
@@ -54,9 +54,7 @@ Namespace Estimating
 
       'Add the ID parameter
       datDatabase.Add("@username", Me.UserName)
-      ' The ID arrives as Short and is widened here. So only IDs up to 32,767 can be asked for
-      ' through this method.
-      datDatabase.Add("@id", CInt(pintEstimateAssemblyID))
+      datDatabase.Add("@id", pintEstimateAssemblyID)
 
       'Execute the procedure and return
       dstData = DirectCast(datDatabase.Execute(Database.ResultType.DataSet, False, True), DataSet)

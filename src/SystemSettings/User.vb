@@ -629,10 +629,8 @@ Namespace SystemSettings
         ''' </summary>
         ''' <param name="intID"></param>
         ''' <remarks></remarks>
-        Public Sub AddReport(ByVal intID As Int16, Optional ByVal ReportType As enuReportType = enuReportType.System)
+        Public Sub AddReport(ByVal intID As Integer, Optional ByVal ReportType As enuReportType = enuReportType.System)
 
-            ' intID is Int16, so IDs above 32767 cannot be added, while ReportExists accepts
-            ' Integer.
             Dim lobjDB As Support.Database
 
             lobjDB = New Support.Database("p_obj_usermyreport_add", ConnectString, True, False, True)
