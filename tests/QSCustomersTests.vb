@@ -110,9 +110,9 @@ Partial Public Class EstimatingTests
         Assert.Equal("ItemCustomerObject|ItemCustomer", prices.DataSetName & "|" & prices.Tables(0).TableName)
         Assert.Equal("7|2|1.25", String.Join("|", {"@id", "@CustomerID", "@ExchangeRate"}.Select(Function(k) StandIn.Sent("p_obj_salesorder_getitemcustomer")(k))))
         Assert.Equal(2, item.GetContractMilestones(9).Tables(0).Rows.Count)
-        Assert.Equal(71, item.InsertContractMilestoneSchedule(4, 3, 1500))
+        Assert.Equal(71, item.InsertContractMilestoneSchedule(4, 3, 1500.75))
         Dim sent = StandIn.Sent("p_obj_sales_order_item_contract_invoice_schedule")
-        Assert.Equal({"4", "3", "1500"}, {sent("@SalesOrderID"), sent("@ContractInvoiceScheduleID"), sent("@ActualInvoiceValue")})
+        Assert.Equal({"4", "3", "1500.75"}, {sent("@SalesOrderID"), sent("@ContractInvoiceScheduleID"), sent("@ActualInvoiceValue")})
     End Sub
 
     <Fact>

@@ -72,11 +72,7 @@ Namespace Customers
             Return objDataSet
         End Function
 
-        ''' <summary>
-        ''' pActualUnitPrice is an Integer, so a Double argument is rounded on the way in under
-        ''' Option Strict Off, using banker's rounding: 12.5 becomes 12 and 13.5 becomes 14.
-        ''' </summary>
-        Public Function InsertContractMilestoneSchedule(pSalesOrderID As Integer, pContractInvoiceScheduleID As Integer, pActualUnitPrice As Integer) As Integer
+        Public Function InsertContractMilestoneSchedule(pSalesOrderID As Integer, pContractInvoiceScheduleID As Integer, pActualUnitPrice As Double) As Integer
             Dim objDatabase As VelveTra.Support.Database
             Dim intID As Integer
 
